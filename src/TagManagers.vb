@@ -1,0 +1,62 @@
+Imports LLRPControl
+Imports RenleTro
+
+''' <summary>
+''' Keeps one record per tag EPC, sorted by EPC. A repeat read refreshes the stored record
+''' instead of replacing it.
+''' </summary>
+Public Class TagManager
+    Inherits SortedDictionary(Of String, TagRecord)
+
+    ''' <summary>
+    ''' Adds/inserts a new TagRecord. Intended to be used to update the list of current RFID read activity
+    ''' </summary>
+    ''' <param name="TagRec"></param>
+    ''' <remarks></remarks>
+    Public Sub UpsertTagRecord(ByVal TagRec As TagRecord)
+        Try
+            Dim tKey As String = TagRec.RFIDTag.EPC
+
+            ' An existing record keeps its FirstSeen, status and NewTag. Only LastSeen is
+            ' taken from the incoming read, which keeps it from expiring, and the incoming
+            ' record is dropped.
+            If (Me.ContainsKey(tKey)) Then
+                Me.Item(tKey).LastSeen = TagRec.LastSeen
+            Else
+                Me.Add(tKey, TagRec)
+            End If
+        Catch ex As Exception
+            ' Errors, such as a Nothing TagRec, are logged and swallowed, so the caller gets
+            ' no failure signal.
+            Logger.Log(Logger.LogLevel.ERR, "Error adding RFID tag to list {0}", ex.Message)
+        End Try
+    End Sub
+
+End Class
+
+''' <summary>
+''' Applies the same upsert rules as TagManager.
+''' </summary>
+Public Class InventoryTagManager
+    Inherits SortedDictionary(Of String, TagRecord)
+
+    ''' <summary>
+    ''' Adds/inserts a new TagRecord. Intended to be used to update the list of current RFID read activity
+    ''' </summary>
+    ''' <param name="TagRec"></param>
+    ''' <remarks></remarks>
+    Public Sub UpsertTagRecord(ByVal TagRec As TagRecord)
+        Try
+            Dim tKey As String = TagRec.RFIDTag.EPC
+
+            If (Me.ContainsKey(tKey)) Then
+                Me.Item(tKey).LastSeen = TagRec.LastSeen
+            Else
+                Me.Add(tKey, TagRec)
+            End If
+        Catch ex As Exception
+            Logger.Log(Logger.LogLevel.ERR, "Error adding RFID tag to list {0}", ex.Message)
+        End Try
+    End Sub
+
+End Class

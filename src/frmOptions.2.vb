@@ -1,0 +1,104 @@
+Imports Westwind.Utilities.Configuration
+
+Partial Public Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    'Local variables to deal with enabled RF Tx antennas
+
+    ''' <summary>
+    ''' Read in options from configuration settings
+    ''' </summary>
+    ''' <param name="e"></param>
+    ''' <remarks></remarks>
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
+
+        ' Controls in tabOptions are visible only while _isEnabledMode is False.
+        For Each t As Control In tabOptions.Controls
+            t.Visible = Not _isEnabledMode
+        Next
+        _currentTab = Nothing
+
+        InitializeGUI(tabGeneral)
+        ChangeActiveTab(tabGeneral)
+
+        'Set up validation object
+        _validator = New NorthernApex.Windows.Forms.FormValidator()
+        AddHandler _validator.MovingFocusToControl, AddressOf mValidator_MovingFocusToControl
+
+        ' This must run after _validator is created, because every binding goes through it.
+        BindValidationRules()
+    End Sub
+
+    Private Sub OnSaveClicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The current password is trimmed before it is compared. The two new entries must match
+        ' exactly, spaces included. Only the trimmed value is stored.
+        If Trim(txtPassword2Current.Text) = CType(App.Configuration, AppConfiguration).Password2 Then
+            If txtPassword2New1.Text = txtPassword2New2.Text Then
+                CType(App.Configuration, AppConfiguration).Password2 = Trim(txtPassword2New1.Text)
+                CType(App.Configuration, AppConfiguration).Write()
+                ' The fields are cleared only after a successful write. If the passwords do not
+                ' match or the current one is wrong, the typed text stays.
+                txtPassword2Current.Text = Nothing
+                txtPassword2New1.Text = Nothing
+                txtPassword2New2.Text = Nothing
+                Return
+            End If
+            ' The new password entries differ. Nothing is written.
+            MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
+            Return
+        End If
+        ' The current password did not match. Nothing is written.
+        Dim result As DialogResult = MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
+    End Sub
+
+#Region "Handle saving / cancel"
+    Private Sub OnOkClicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        ' If validation fails, nothing is saved and DialogResult is left unset, so the dialog
+        ' stays open.
+        If ValidateAll() Then
+            SaveToConfiguration()
+
+            Me.DialogResult = Windows.Forms.DialogResult.OK
+        End If
+
+    End Sub
+    Private Sub OnCancelClicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+    End Sub
+#End Region
+
+
+    'Handle validation
+    Public Sub mValidator_MovingFocusToControl(ByVal Ctrl As System.Windows.Forms.Control)
+        ' TryCast yields Nothing when the control's parent is not a TabPage. For example, the
+        ' antenna check boxes sit inside GroupBox3.
+        ChangeActiveTab(TryCast(Ctrl.Parent, TabPage), Nothing)
+    End Sub
+
+
+    ''' <summary>
+    ''' Initialize GUI from configuration object
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub BindValidationRules()
+        'Load from configuration
+        _validator.BindConfig(cbImpinjSuppressHubLEDs, CType(App.Configuration, AppConfiguration).SuppressHubLEDs)
+        _validator.BindConfig(cbNoDRMode, CType(App.Configuration, AppConfiguration).UseNoDRMode)
+
+        ' -100 and 100 are the bounds passed for receiver sensitivity.
+        _validator.BindConfig(txtRxSensitivity, CType(App.Configuration, AppConfiguration).RX_sensitivity_dBm, -100, 100, 0, CType(True, System.Boolean), CType(True, System.Boolean))
+
+        _validator.BindConfig(txtRG900TxPower_dBm, CType(App.Configuration, AppConfiguration).RG900_Tx_Power_dBm, -20, AppConfiguration.default_RG900TxPowerdBm, CType(True, System.Boolean), CType(True, System.Boolean))
+
+
+        'Load antenna enabled values
+        mEnabledAntennas = App2.BitStringUtil.StringToBits(CType(App.Configuration, AppConfiguration).Enabled_TX_Antennas)
+        ' Indexes 0 to 3 need at least four bits. A shorter array throws IndexOutOfRangeException.
+        cbAnt1.Checked = mEnabledAntennas(0)
+        cbAnt2.Checked = mEnabledAntennas(1)
+        cbAnt3.Checked = mEnabledAntennas(2)
+        cbAnt4.Checked = mEnabledAntennas(3)
+    End Sub
+End Class
