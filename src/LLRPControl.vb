@@ -341,7 +341,8 @@ Partial Public Class LLRPControl
 
                 For Each RxSensitivity As UInt16 In mRxSensitivityAndIndex.Keys
                     If (RxSensitivity > LookupRxSensitivity) Then
-                        If ((LookupRxSensitivity - LastRxSens) < (RxSensitivity - LookupRxSensitivity)) Then
+                        ' Below the lowest key there is no lower entry to take.
+                        If ((RxSensitivity > mRxSensitivityAndIndex.Keys(0)) AndAlso ((LookupRxSensitivity - LastRxSens) < (RxSensitivity - LookupRxSensitivity))) Then
                             Ret = LastRxSens
                         Else
                             Ret = RxSensitivity
@@ -474,7 +475,8 @@ Partial Public Class LLRPControl
 
                 For Each TxPower As UInt16 In mTxPowerAndIndex.Keys
                     If (TxPower > LookupTxPower) Then
-                        If ((LookupTxPower - LastTxPower) < (TxPower - LookupTxPower)) Then
+                        ' Below the lowest key there is no lower entry to take.
+                        If ((TxPower > mTxPowerAndIndex.Keys(0)) AndAlso ((LookupTxPower - LastTxPower) < (TxPower - LookupTxPower))) Then
                             Ret = LastTxPower
                         Else
                             Ret = TxPower
@@ -966,7 +968,9 @@ Partial Public Class LLRPControl
 
                     'Handle any received tag reports
                     Do While ((Not mTagEventQueue.IsEmpty) AndAlso (WakeCtr <= 8))
-                        Me.HandleProductTags(mTagEventQueue.Dequeue())
+                        ' Each TagReportData becomes the TagActivity that HandleProductTags takes.
+                        Me.HandleProductTags(mTagEventQueue.Dequeue().ConvertAll(
+                            Function(TRD) New TagActivity(New EPCMemory(New EPCEncoding(TRD.EPC)), TRD.AntennaID, TRD.PeakRSSI, TRD.SerializedTID)))
                         WakeCtr += 1
                     Loop
 
@@ -1021,6 +1025,9 @@ Partial Public Class LLRPControl
                 ' ReadTagStart drops the connection; the next pass of ThreadMain reconnects and
                 ' re-runs InitDevice.
                 Me.Cleanup()
+
+            Case (CtrlEventId.ReadTagStop)     'V.2.7
+                Me.HandleCancelReadTagRequest(CtrlEvent.Data)
 
         End Select
     End Sub
@@ -1215,6 +1222,63 @@ Partial Public Class LLRPControl
         Return CBool(1)
     End Function
 
+    ''' <summary>
+    ''' Asks the reader for its capabilities: antenna count, manufacturer and model codes, firmware
+    ''' version, detailed version, and its transmit power and receive sensitivity tables, whose
+    ''' values are kept in the units of TxPowerList and RxSensitivityList. One AntennaControl per
+    ''' antenna, at the power SetReaderConfiguration sets.
+    ''' </summary>
+    Protected Function GetRegulatoryCapabilities() As Boolean     'V.2.7
+        Dim Res As Message = Nothing
+        Dim Err As ERROR_MESSAGE = Nothing
+        mLLRPComm.SendMessage(New GET_READER_CAPABILITIES(0), Res, Err)
+        Dim CapRes As GET_READER_CAPABILITIES_RESPONSE = TryCast(Res, GET_READER_CAPABILITIES_RESPONSE)
+        If (CapRes Is Nothing) Then
+            Logger.LogError("<LLRPComm> LLRPControl: No reply on get reader capabilities")
+            Return CBool(0)
+        End If
+
+        mRdrCap = New ReaderCapabilities()
+        mTxPowerList.Clear()
+        mRxSensitivityList.Clear()
+        For Each Param As Parameter In CapRes.SubParameters
+            Select Case (Param.ParameterTypeNum)
+                Case (ParameterTypeNum.GeneralDeviceCapabilities)
+                    Dim GDC As GeneralDeviceCapabilities = CType(Param, GeneralDeviceCapabilities)
+                    mRdrCap.MaxSupportedAntennas = GDC.MaxNumberOfAntennaSupported
+                    mRdrCap.DeviceManufacturer = GDC.DeviceManufacturerName
+                    mRdrCap.ModelName = GDC.ModelName
+                    mRdrCap.FirmwareVersion = GDC.ReaderFirmwareVersion
+                    ' The reader gives sensitivity in dB above -80 dBm, as RxSensitivityList keeps it.
+                    For Each Entry As ReceiveSensitivityTableEntry In GDC.ReceiveSensitivityTableEntry
+                        mRxSensitivityList.Add(Entry.Index, Entry.ReceiveSensitivityValue)
+                    Next
+
+                Case (ParameterTypeNum.RegulatoryCapabilities)
+                    ' The reader gives power in hundredths of a dBm, as TxPowerList keeps it.
+                    For Each UBC As UHFBandCapabilities In Param.SubParameters.OfType(Of UHFBandCapabilities)()
+                        For Each Entry As TransmitPowerLevelTableEntry In UBC.TransmitPowerLevelTableEntry
+                            mTxPowerList.Add(Entry.Index, Entry.TransmitPowerValue)
+                        Next
+                    Next
+
+                Case (ParameterTypeNum.Custom)
+                    mRdrCap.DetailedVersion = TryCast(Param, ImpinjDetailedVersion)
+
+                Case Else
+            End Select
+        Next
+
+        mNumAntennas = mRdrCap.MaxSupportedAntennas
+        mMfrNameCode = mRdrCap.DeviceManufacturer
+        mModelNameCode = mRdrCap.ModelName
+        mFirmwareVersion = mRdrCap.FirmwareVersion
+        For AntennaId As Integer = 1 To mNumAntennas
+            mAntennaControlList(AntennaId) = New AntennaControl(AntennaId, mTxPowerList.GetTxPowerIndex(mTxPower_dBm), mTxPowerList.FindClosestTxPower(mTxPower_dBm))
+        Next
+        Return CBool(1)
+    End Function
+
     Protected Function SetReaderConfiguration() As Boolean
         Dim NotifySettings As ReaderEventNotificationSpec = New ReaderEventNotificationSpec()
         NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.GPI_0_event, CBool(1)))
@@ -1262,6 +1326,23 @@ Partial Public Class LLRPControl
         End If
 
         Return Ret
+    End Function
+
+    ''' <summary>
+    ''' Closes the connection with the close-connection message; False, logged, without an
+    ''' acknowledgement.
+    ''' </summary>
+    Private Function Disconnect() As Boolean     'V.2.7
+        Dim Res As Message = Nothing
+        Dim Err As ERROR_MESSAGE = Nothing
+        mLLRPComm.SendMessage(New CLOSE_CONNECTION(0), Res, Err)
+        Dim AckRes As CLOSE_CONNECTION_RESPONSE = TryCast(Res, CLOSE_CONNECTION_RESPONSE)
+        If ((AckRes Is Nothing) OrElse (AckRes.LLRPStatus.StatusCode <> StatusCode.M_Success)) Then
+            Logger.LogError("<LLRPComm> LLRPControl: No acknowledgement on close connection")
+            Return CBool(0)
+        End If
+
+        Return CBool(1)
     End Function
 
     Protected Function DeleteAllSpecs() As Boolean      'V.1.3
@@ -1550,7 +1631,7 @@ Partial Public Class LLRPControl
     ''' Repeat read: the record goes back into mTagMgr and no TagObserved is raised.
     ''' </summary>
     Protected Sub HandleTagRecordRead(TagRec As TagRecord, TagAct As TagActivity)
-        mTagMgr.AddTagRecord(TagRec)
+        mTagMgr.UpsertTagRecord(TagRec)
     End Sub
 
     ''' <summary>
@@ -1565,7 +1646,7 @@ Partial Public Class LLRPControl
         Me.OnTagRead(TagAct)
 
         If (NewTagRec IsNot Nothing) Then
-            mTagMgr.AddTagRecord(NewTagRec)
+            mTagMgr.UpsertTagRecord(NewTagRec)
         End If
     End Sub
 

@@ -68,6 +68,10 @@ Public Class SystemManager
     NetworkSettingsChanged = 13
     ReaderSettingsChanged = 14
     ResetFault = 15
+    ReaderConnectionStarted = 16
+    ReaderConnectionFailed = 17
+    ReaderStarted = 18
+    ReaderDisconnected = 19
   End Enum
 
   ''' <summary>
@@ -189,6 +193,7 @@ Public Class SystemManager
   Protected mReaderCtrl As LLRPControl
 
   Private Shared mProdCountFilePath As String = Nothing
+  Private Shared mSystemManager As SystemManager = Nothing
   ''' <summary>
   ''' A shared 4-byte buffer (indexes 0 to 3) that is reused by every write.
   ''' </summary>
@@ -215,6 +220,34 @@ Public Class SystemManager
 #End Region
 
 #Region "Public Methods"
+
+  ''' <summary>
+  ''' The one SystemManager of the program, created on first use.
+  ''' </summary>
+  Public Shared Function SubscribeSystemManager() As SystemManager
+    If (mSystemManager Is Nothing) Then
+      mSystemManager = New SystemManager()
+    End If
+    Return mSystemManager
+  End Function
+
+  Public Sub StartRunning()
+    Call Start()
+  End Sub
+
+  ''' <summary>
+  ''' True when the system thread ended within Timeout_ms.
+  ''' </summary>
+  Public Function StopRunning(ByVal Timeout_ms As Integer) As Boolean
+    Return [Stop](Timeout_ms)
+  End Function
+
+  ''' <summary>
+  ''' The reader's address changed. Queued like the other settings changes.
+  ''' </summary>
+  Public Sub ReconnectReader()
+    Call SignalEvent(SysEventCode.RFIDConnectionChanged, Nothing)
+  End Sub
 
   ''' <summary>
   ''' Queued so the reconfiguration runs on the system thread.
@@ -246,17 +279,17 @@ Public Class SystemManager
     Startup()
     Call SignalEvent(SysEventCode.Initialize, Nothing)
 
-    HndlsToCheck(0) = DisposeEvent
-    HndlsToCheck(1) = mSysEventQueue.NewItemEvent
+    HndlsToCheck(0) = AbortRequestEvent
+    HndlsToCheck(1) = mSysEventQueue.EventDataAvailable
 
     Do
       Try
-        ' The queue is drained fully before checking DisposeEvent, so events already queued are
+        ' The queue is drained fully before checking AbortRequestEvent, so events already queued are
         ' processed before shutdown.
         While (Not mSysEventQueue.IsEmpty)
           Call ProcessEvent(mSysEventQueue.Dequeue)
         End While
-        If (DisposeEvent.WaitOne(0, False)) Then
+        If (AbortRequestEvent.WaitOne(0, False)) Then
           QuitNow = True
         Else
           ' The timeout wakes the loop every WakeUpInterval_ms even without a signal, so a dispose
@@ -280,7 +313,7 @@ Public Class SystemManager
     mSysEventQueue = New Utility.BlockingQueue(Of SysEvent)(MaxMsgHistoryCount)
     Call ReadProductionCount(mCurProdCount)
 
-    mReaderCtrl = New LLRPControl(App.Configuration.ReaderAdrs)
+    mReaderCtrl = New LLRPControl(App.Configuration.ReaderAddress)
     Call CreateReaderConfig()
 
     ' Handlers are attached before Start so that no early connection or tag event is missed.
@@ -346,6 +379,9 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
+
+                Case SysEventCode.RFIDConnectionChanged
+                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Idle
@@ -364,6 +400,9 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
+
+                Case SysEventCode.RFIDConnectionChanged
+                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Running
@@ -382,6 +421,9 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
+
+                Case SysEventCode.RFIDConnectionChanged
+                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Fault
@@ -400,6 +442,9 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
+
+                Case SysEventCode.RFIDConnectionChanged
+                  Call HandleRFIDConnectionChanged()
               End Select
 
           End Select
@@ -461,7 +506,7 @@ Public Class SystemManager
 
       Select Case (mCurState)
         Case RunState.Idle
-          Call mReaderCtrl.PauseInventory(0)
+          Call mReaderCtrl.StopInventoryWithWait(0)
 
         Case RunState.Running
           ' Running and Fault call StartHost again with fixed flags, overriding the general call
@@ -486,7 +531,7 @@ Public Class SystemManager
     Try
       Select Case (mCurState)
         Case RunState.Running
-          Call mReaderCtrl.PauseInventory(0)
+          Call mReaderCtrl.StopInventoryWithWait(0)
 
         Case RunState.Startup
 
@@ -564,9 +609,20 @@ Public Class SystemManager
   ''' is.
   ''' </summary>
   Protected Sub HandleReaderSettingsChanged()
-    Call mReaderCtrl.BaseStop()
+    Call mReaderCtrl.StopInventory()
     CreateReaderConfig()
     Call mReaderCtrl.StartInventory(0)
+  End Sub
+
+  ''' <summary>
+  ''' ReadTagStart drops the reader's connection, so the reader's next pass connects to the new
+  ''' address. Without a connection the next attempt takes the new address anyway.
+  ''' </summary>
+  Protected Sub HandleRFIDConnectionChanged()
+    mReaderCtrl.IPAddress = App.Configuration.ReaderAddress
+    If (mReaderCtrl.IsConnected) Then
+      Call mReaderCtrl.StartReadTag(0)
+    End If
   End Sub
 
   Protected Sub HandleHostIPAddressChanged()
@@ -578,12 +634,12 @@ Public Class SystemManager
       ' The host is created lazily, on the first report of a started reader, because it needs the
       ' reader's UnitType.
       If (mHostCtrl Is Nothing) Then
-        Call CreateHost(mReaderCtrl.UnitType)
+        Call CreateHost(mReaderCtrl.ModeName)
       End If
       ' always push to indicate reader was reconnected
       Call mHostCtrl.StartHost(True, True, IsConnected)
       mReaderCanError = False
-      Call SetState(RunState.Idle)
+      Call SetState(If(IsConnected AndAlso mStation IsNot Nothing, RunState.Running, RunState.Idle))
     Else
       ' The reader can be faulted only after ReaderStartupTimerCallback has set mReaderCanError. A
       ' disconnect before then leaves the state unchanged.
@@ -603,10 +659,11 @@ Public Class SystemManager
   End Sub
 
   Protected Sub HandleAuthChange(ByVal AuthReply As AuthenticationReply)
-    If (AuthReply.Failed) Then
+    If (AuthReply.AuthenticationFailed) Then
       Call SetState(RunState.ReaderFault)
     ElseIf (mHostCtrl.GetStationInfo(AuthReply.AssignedStationNumber, mStation)) Then
       Call mStation.EnableXFerToBackup()
+      Call SetState(RunState.Running)
     End If
   End Sub
 
@@ -639,15 +696,15 @@ Public Class SystemManager
   Private Sub CreateReaderConfig()
     ' Antennas are cleared first so ports disabled in the new settings do not keep an earlier
     ' configuration.
-    Call mReaderCtrl.ClearAllAntennas()
+    Call mReaderCtrl.ClearAntennaConfiguration()
 
-    Dim AntennaEnabled As Boolean() = BitStringUtil.StringToBits(App.Configuration.AntennaScale10dBm)
+    Dim AntennaEnabled As Boolean() = BitStringUtil.StringToBits(App.Configuration.Enabled_TX_Antennas)
 
     For Idx As Integer = 0 To (Enumerable.Count(Of Boolean)(AntennaEnabled) - 1)
       If (AntennaEnabled(Idx)) Then
         ' Bit index is zero-based and antenna ports start at 1: index 0 configures port 1, index 2
         ' configures port 3. Every enabled port gets the same Tx power and Rx sensitivity.
-        Call mReaderCtrl.SetAntennaConfig(Idx + 1, App.Configuration.TxPower_dBm, App.Configuration.RxSens_dBm)
+        Call mReaderCtrl.SetAntennaConfiguration(Idx + 1, App.Configuration.RG900_Tx_Power_dBm, App.Configuration.RX_sensitivity_dBm)
       End If
     Next
   End Sub

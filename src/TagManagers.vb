@@ -1,5 +1,5 @@
-Imports LLRPControl
-Imports RenleTro
+Imports Visibility_Portal.LLRPControl
+Imports NorthernApex
 
 ''' <summary>
 ''' Keeps one record per tag EPC, sorted by EPC. A repeat read refreshes the stored record
@@ -15,7 +15,7 @@ Public Class TagManager
     ''' <remarks></remarks>
     Public Sub UpsertTagRecord(ByVal TagRec As TagRecord)
         Try
-            Dim tKey As String = TagRec.RFIDTag.EPC
+            Dim tKey As String = TagRec.RFIDTag.EPCTag.EPC
 
             ' An existing record keeps its FirstSeen, status and NewTag. Only LastSeen is
             ' taken from the incoming read, which keeps it from expiring, and the incoming
@@ -32,6 +32,26 @@ Public Class TagManager
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Whether a record holds the tag with these serialized TID bytes.
+    ''' </summary>
+    Public Function HasEPCTag(ByVal TIDBytes As Byte()) As Boolean
+        Return (Me.GetNextTagRecord(TIDBytes) IsNot Nothing)
+    End Function
+
+    ''' <summary>
+    ''' The first record, in EPC order, whose tag has these serialized TID bytes; Nothing if none.
+    ''' The records stay keyed by EPC, so this is a search.
+    ''' </summary>
+    Public Function GetNextTagRecord(ByVal TIDBytes As Byte()) As TagRecord
+        For Each TagRec As TagRecord In Me.Values
+            If (TagRec.RFIDTag.SerializedTIDAsBytes().SequenceEqual(TIDBytes)) Then
+                Return TagRec
+            End If
+        Next
+        Return Nothing
+    End Function
+
 End Class
 
 ''' <summary>
@@ -47,7 +67,7 @@ Public Class InventoryTagManager
     ''' <remarks></remarks>
     Public Sub UpsertTagRecord(ByVal TagRec As TagRecord)
         Try
-            Dim tKey As String = TagRec.RFIDTag.EPC
+            Dim tKey As String = TagRec.RFIDTag.EPCTag.EPC
 
             If (Me.ContainsKey(tKey)) Then
                 Me.Item(tKey).LastSeen = TagRec.LastSeen

@@ -1,5 +1,5 @@
-Imports LLRPControl
-Imports RenleTro.CabineTRACK
+Imports Visibility_Portal.LLRPControl
+Imports NorthernApex.CabineTRACK
 
 Public Class TagRecord
 

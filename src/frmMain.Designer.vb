@@ -33,7 +33,7 @@ Partial Class frmMain
         Me.lblStationNumberValue = New System.Windows.Forms.Label()
         Me.lblCoreStatus = New System.Windows.Forms.Label()
         Me.lblReaderStatus = New System.Windows.Forms.Label()
-        Me.RenleTroRFIDLogo225x1331 = New RenleTro.RenleTroRFIDLogo225x133()
+        Me.RenleTroRFIDLogo225x1331 = New NorthernApex.RenleTroRFIDLogo225x133()
         Me.dgvCartContents = New System.Windows.Forms.DataGridView()
         Me.colBarcodeDGV = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colTimestampDGV = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -366,7 +366,7 @@ Partial Class frmMain
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents RenleTroRFIDLogo225x1331 As RenleTro.RenleTroRFIDLogo225x133
+    Friend WithEvents RenleTroRFIDLogo225x1331 As NorthernApex.RenleTroRFIDLogo225x133
     Friend WithEvents lblStationNumber As System.Windows.Forms.Label
     Friend WithEvents lblStationNumberValue As System.Windows.Forms.Label
     Friend WithEvents btnMenu As System.Windows.Forms.Button

@@ -1,6 +1,6 @@
-Imports RenleTro.Logger
-Imports RenleTro
-Imports RenleTro.CabineTRACK.Omega
+Imports NorthernApex.Logger
+Imports NorthernApex
+Imports NorthernApex.CabineTRACK.Omega
 
 Public Class frmMain
     Inherits System.Windows.Forms.Form
@@ -158,10 +158,10 @@ Public Class frmMain
             Using frmOpts As New frmOptions(Confirm)
                 ' These values are taken before the dialog so that changes can be detected after
                 ' it closes.
-                Dim oldStatusWindow As Double = App.Configuration.StatusWindow
-                Dim oldCountRefresh As Integer = App.Configuration.CountRefresh
-                Dim oldInfo1 As String = App.Configuration.Info1
-                Dim oldInfo2 As String = App.Configuration.Info2
+                Dim oldStatusWindow As Double = App.Configuration.RG900_Tx_Power_dBm
+                Dim oldCountRefresh As Integer = App.Configuration.RX_sensitivity_dBm
+                Dim oldInfo1 As String = App.Configuration.Enabled_TX_Antennas
+                Dim oldInfo2 As String = App.Configuration.ReaderAddress
                 Dim oldInfo3 As String = App.Configuration.Info3
                 Dim result As DialogResult = frmOpts.ShowDialog
 
@@ -169,14 +169,14 @@ Public Class frmMain
 
                 ' The comparisons are case-sensitive, so a change in letter case alone still
                 ' triggers RevertConfiguration.
-                If oldStatusWindow <> App.Configuration.StatusWindow OrElse
-                 oldCountRefresh <> App.Configuration.CountRefresh OrElse
-                 String.Compare(oldInfo1, App.Configuration.Info1, False) <> 0 Then
-                    mSystemManager.RevertConfiguration()
+                If oldStatusWindow <> App.Configuration.RG900_Tx_Power_dBm OrElse
+                 oldCountRefresh <> App.Configuration.RX_sensitivity_dBm OrElse
+                 String.Compare(oldInfo1, App.Configuration.Enabled_TX_Antennas, False) <> 0 Then
+                    mSystemManager.SetRFIDConfigurationChanged()
                 End If
 
-                ' Only a change to Info2 reconnects the reader.
-                If String.Compare(oldInfo2, App.Configuration.Info2, False) <> 0 Then
+                ' Only a change to the reader's address reconnects the reader.
+                If String.Compare(oldInfo2, App.Configuration.ReaderAddress, False) <> 0 Then
                     mSystemManager.ReconnectReader()
                 End If
             End Using
@@ -281,17 +281,17 @@ Public Class frmMain
 
     Private Sub Frm_EventProcessed_UI(ByVal CurrentState As SystemManager.RunState, ByVal syEvent As SystemManager.SysEvent)
 
-        ' The type of Data depends on SysCode. A mismatch makes CType throw InvalidCastException.
-        Select Case syEvent.SysCode
-            Case SystemManager.SysEventCode.Authenticated
+        ' The type of Data depends on EventCode. A mismatch makes CType throw InvalidCastException.
+        Select Case syEvent.EventCode
+            Case SystemManager.SysEventCode.AuthenticationChanged
                 HandleAuthChange(CType(syEvent.Data, AuthenticationReply))
-            Case SystemManager.SysEventCode.StationLogIn
+            Case SystemManager.SysEventCode.StationLogOnChanged
                 HandlStationLogOnChange(CType(syEvent.Data, Station))
             Case SystemManager.SysEventCode.TagObserved
                 UpdateObservedTagUI(CType(syEvent.Data, TagObservation))
-            Case SystemManager.SysEventCode.CoreConnectionChanged
+            Case SystemManager.SysEventCode.HostStatusChanged
                 SetCoreStatus(CBool(syEvent.Data))
-            Case SystemManager.SysEventCode.ReaderConnectionChanged
+            Case SystemManager.SysEventCode.RFIDStatusChanged
                 UIUpdateReaderState(CBool(syEvent.Data))
             ' These reader-phase codes are accepted but change nothing on screen.
             Case SystemManager.SysEventCode.ReaderConnectionStarted,
@@ -453,7 +453,7 @@ Public Class frmMain
         Me.tmrClearCount.Enabled = False
 
         ' clear all tags and the counts
-        mSystemManager.ClearObservedTags()
+        mSystemManager.ProductionClear()
         Me.dgvCartContents.Rows.Clear()
         UIUpdateCounts()
 

@@ -20,7 +20,7 @@ Partial Public Class frmOptions
         _currentTab = Nothing
 
         InitializeGUI(tabGeneral)
-        ChangeActiveTab(tabGeneral)
+        ActivateTabPage(tabGeneral, Nothing)
 
         'Set up validation object
         _validator = New NorthernApex.Windows.Forms.FormValidator()
@@ -67,14 +67,46 @@ Partial Public Class frmOptions
     Private Sub OnCancelClicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
+
+    ''' <summary>
+    ''' Checks the fields BindValidationRules binds; the first failing one gets the focus.
+    ''' </summary>
+    Private Function ValidateAll() As Boolean
+        Return _validator.Validate(txtRxSensitivity) AndAlso _validator.Validate(txtRG900TxPower_dBm)
+    End Function
+
+    Private Sub SaveToConfiguration()
+        Dim Config As AppConfiguration = CType(App.Configuration, AppConfiguration)
+        Config.SuppressHubLEDs = cbImpinjSuppressHubLEDs.Checked
+        Config.UseNoDRMode = cbNoDRMode.Checked
+        Config.RX_sensitivity_dBm = CInt(txtRxSensitivity.Text)
+        Config.RG900_Tx_Power_dBm = CDbl(txtRG900TxPower_dBm.Text)
+        mEnabledAntennas(0) = cbAnt1.Checked
+        mEnabledAntennas(1) = cbAnt2.Checked
+        mEnabledAntennas(2) = cbAnt3.Checked
+        mEnabledAntennas(3) = cbAnt4.Checked
+        Config.Enabled_TX_Antennas = App2.BitStringUtil.BitsToString(mEnabledAntennas)
+        Config.ReaderAddress = txtRFIDIPAddressValue.Text
+        Config.Write()
+    End Sub
 #End Region
+
+    ''' <summary>
+    ''' Fills the fields that BindValidationRules does not bind.
+    ''' </summary>
+    Private Sub InitializeGUI(ByVal Page As TabPage)
+        txtRFIDIPAddressValue.Text = App.Configuration.ReaderAddress
+        txtDeviceName.Text = App.Configuration.DeviceName
+        txtReaderPort.Text = CStr(App.Configuration.ReaderPort)
+        txtReaderTimeout.Text = CStr(App.Configuration.ReaderTimeout)
+    End Sub
 
 
     'Handle validation
     Public Sub mValidator_MovingFocusToControl(ByVal Ctrl As System.Windows.Forms.Control)
         ' TryCast yields Nothing when the control's parent is not a TabPage. For example, the
         ' antenna check boxes sit inside GroupBox3.
-        ChangeActiveTab(TryCast(Ctrl.Parent, TabPage), Nothing)
+        ActivateTabPage(TryCast(Ctrl.Parent, TabPage), Nothing)
     End Sub
 
 

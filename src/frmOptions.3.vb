@@ -12,35 +12,35 @@ Partial Public Class frmOptions
     Private Function ValidateOptions() As Boolean
         ' And evaluates all four checkbox comparisons. The branch fires only when every state
         ' matches its configured value at once.
-        If If(cbxReadyAntenna.Checked, 1, 0) = ConstantResolver.GetInt32(4284) And
-           If(cbxActiveAntenna.Checked, 1, 0) = ConstantResolver.GetInt32(4288) And
-           If(cbxPassAntenna.Checked, 1, 0) = ConstantResolver.GetInt32(4292) And
-           If(cbxFailAntenna.Checked, 1, 0) = ConstantResolver.GetInt32(4296) Then
+        If If(cbAnt1.Checked, 1, 0) = ConstantResolver.GetInt32(4284) And
+           If(cbAnt2.Checked, 1, 0) = ConstantResolver.GetInt32(4288) And
+           If(cbAnt3.Checked, 1, 0) = ConstantResolver.GetInt32(4292) And
+           If(cbAnt4.Checked, 1, 0) = ConstantResolver.GetInt32(4296) Then
             MessageBox.Show(StringResources.GetString(5647), StringResources.GetString(5688), CType(ConstantResolver.GetInt32(4300), MessageBoxButtons), CType(ConstantResolver.GetInt32(4304), MessageBoxIcon), CType(ConstantResolver.GetInt32(4308), MessageBoxDefaultButton), CType(ConstantResolver.GetInt32(4312), MessageBoxOptions))
-            SelectTabButton(btnAntennas)
-            cbxReadyAntenna.Focus()
+            SelectTabButton(btnRFIDReader)
+            cbAnt1.Focus()
             ' Checks run in a fixed order, and the first failure returns. Only one message is
             ' shown, and focus goes to that field.
             Return ConstantResolver.GetInt32(4316) <> 0
         ElseIf Not _validator.Validate(txtDeviceName) Then
             'Highlight the tab page with the first error
             MessageBox.Show(StringResources.GetString(5705), StringResources.GetString(5688), CType(ConstantResolver.GetInt32(4320), MessageBoxButtons), CType(ConstantResolver.GetInt32(4324), MessageBoxIcon), CType(ConstantResolver.GetInt32(4328), MessageBoxDefaultButton), CType(ConstantResolver.GetInt32(4332), MessageBoxOptions))
-            tabControl.SelectedTab = tabControl.TabPages(StringResources.GetString(4423))
+            tbcPanels.SelectedTab = tbcPanels.TabPages(StringResources.GetString(4423))
             txtDeviceName.Focus()
             Return ConstantResolver.GetInt32(4336) <> 0
-        ElseIf Not _validator.Validate(txtReaderAddress) Then
+        ElseIf Not _validator.Validate(txtRFIDIPAddressValue) Then
             MessageBox.Show(StringResources.GetString(5837), StringResources.GetString(5688), CType(ConstantResolver.GetInt32(4340), MessageBoxButtons), CType(ConstantResolver.GetInt32(4344), MessageBoxIcon), CType(ConstantResolver.GetInt32(4348), MessageBoxDefaultButton), CType(ConstantResolver.GetInt32(4352), MessageBoxOptions))
-            tabControl.SelectedTab = tabControl.TabPages(StringResources.GetString(5956))
-            txtReaderAddress.Focus()
+            tbcPanels.SelectedTab = tbcPanels.TabPages(StringResources.GetString(5956))
+            txtRFIDIPAddressValue.Focus()
             Return ConstantResolver.GetInt32(4356) <> 0
         ElseIf Not _validator.Validate(txtReaderPort) Then
             MessageBox.Show(StringResources.GetString(5971), StringResources.GetString(5688), CType(ConstantResolver.GetInt32(4360), MessageBoxButtons), CType(ConstantResolver.GetInt32(4364), MessageBoxIcon), CType(ConstantResolver.GetInt32(4368), MessageBoxDefaultButton), CType(ConstantResolver.GetInt32(4372), MessageBoxOptions))
-            tabControl.SelectedTab = tabControl.TabPages(StringResources.GetString(5956))
+            tbcPanels.SelectedTab = tbcPanels.TabPages(StringResources.GetString(5956))
             txtReaderPort.Focus()
             Return ConstantResolver.GetInt32(4376) <> 0
         ElseIf Not _validator.Validate(txtReaderTimeout) Then
             MessageBox.Show(StringResources.GetString(6072), StringResources.GetString(5688), CType(ConstantResolver.GetInt32(4380), MessageBoxButtons), CType(ConstantResolver.GetInt32(4384), MessageBoxIcon), CType(ConstantResolver.GetInt32(4388), MessageBoxDefaultButton), CType(ConstantResolver.GetInt32(4392), MessageBoxOptions))
-            tabControl.SelectedTab = tabControl.TabPages(StringResources.GetString(5956))
+            tbcPanels.SelectedTab = tbcPanels.TabPages(StringResources.GetString(5956))
             txtReaderTimeout.Focus()
             Return ConstantResolver.GetInt32(4396) <> 0
         Else
@@ -51,7 +51,7 @@ Partial Public Class frmOptions
     Private Sub SaveOptions()
         'Save configuration details
         App.Configuration.DeviceName = txtDeviceName.Text
-        App.Configuration.ReaderAddress = txtReaderAddress.Text
+        App.Configuration.ReaderAddress = txtRFIDIPAddressValue.Text
         ' This relies on ValidateOptions having passed first. CInt and CDbl throw on text they
         ' cannot convert.
         App.Configuration.ReaderPort = CInt(txtReaderPort.Text)
@@ -59,12 +59,12 @@ Partial Public Class frmOptions
 
         ' mEnabledAntennas must already be allocated and cover these indices. Entries not set
         ' here keep their earlier values.
-        mEnabledAntennas(ConstantResolver.GetInt32(4404)) = cbxReadyAntenna.Checked
-        mEnabledAntennas(ConstantResolver.GetInt32(4408)) = cbxActiveAntenna.Checked
-        mEnabledAntennas(ConstantResolver.GetInt32(4412)) = cbxPassAntenna.Checked
-        mEnabledAntennas(ConstantResolver.GetInt32(4416)) = cbxFailAntenna.Checked
+        mEnabledAntennas(ConstantResolver.GetInt32(4404)) = cbAnt1.Checked
+        mEnabledAntennas(ConstantResolver.GetInt32(4408)) = cbAnt2.Checked
+        mEnabledAntennas(ConstantResolver.GetInt32(4412)) = cbAnt3.Checked
+        mEnabledAntennas(ConstantResolver.GetInt32(4416)) = cbAnt4.Checked
 
-        App.Configuration.EnabledAntennas = BitStringUtil.BitsToString(mEnabledAntennas)
+        App.Configuration.Enabled_TX_Antennas = BitStringUtil.BitsToString(mEnabledAntennas)
         ' Write runs only after every field is assigned, so a partial set is never written.
         App.Configuration.Write()
     End Sub
@@ -78,7 +78,7 @@ Partial Public Class frmOptions
         ' The page name is a prefix plus the button name with its leading characters cut off.
         ' GetButtonName does the reverse, so both naming rules must stay paired. A button name
         ' shorter than the cut throws.
-        Dim page As TabPage = TryCast(FindControl(tabControl, StringResources.GetString(6185) & button.Name.Substring(ConstantResolver.GetInt32(4420))), TabPage)
+        Dim page As TabPage = TryCast(FindControl(tbcPanels, StringResources.GetString(6185) & button.Name.Substring(ConstantResolver.GetInt32(4420))), TabPage)
         ActivateTabPage(page, button)
     End Sub
 
@@ -90,19 +90,19 @@ Partial Public Class frmOptions
         If page.Equals(_currentTab) Then Return
 
         'Activate the tabPage passed
-        tabControl.SelectedTab = page
-        ' _currentTab changes only here. Setting tabControl.SelectedTab directly leaves it
+        tbcPanels.SelectedTab = page
+        ' _currentTab changes only here. Setting tbcPanels.SelectedTab directly leaves it
         ' pointing at the earlier page.
         _currentTab = page
 
         'Find the button of the current tab page
-        If button Is Nothing Then button = FindButton(tlpLeft, GetButtonName(page))
+        If button Is Nothing Then button = FindButton(tlpMenu, GetButtonName(page))
 
         If button IsNot Nothing Then
-            lblPageTitle.Text = button.Text & StringResources.GetString(6192)
+            lblOptionName.Text = button.Text & StringResources.GetString(6192)
         Else
             'This button can't be found
-            lblPageTitle.Text = StringResources.GetString(6209)
+            lblOptionName.Text = StringResources.GetString(6209)
         End If
     End Sub
 
@@ -140,7 +140,7 @@ Partial Public Class frmOptions
 
     Private Sub SelectTabButton(ByVal button As Button)
         'Change the button color of button not used
-        For Each otherButton As Button In Me.tlpLeft.Controls
+        For Each otherButton As Button In Me.tlpMenu.Controls
             otherButton.ForeColor = Colors.DefaultForeColor
         Next
 
@@ -163,9 +163,24 @@ Partial Public Class frmOptions
 
     Private Sub btnPing_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' If PingHost throws, the reset below is skipped, because there is no Try/Finally.
-        btnPing.Enabled = ConstantResolver.GetInt32(4436) <> 0
-        PingHost(txtReaderAddress.Text)
-        btnPing.Enabled = ConstantResolver.GetInt32(4440) <> 0
+        btnRFIDPing.Enabled = ConstantResolver.GetInt32(4436) <> 0
+        PingHost(txtRFIDIPAddressValue.Text)
+        btnRFIDPing.Enabled = ConstantResolver.GetInt32(4440) <> 0
+    End Sub
+
+    ''' <summary>
+    ''' Pings the address once and says whether it answered. A name that does not resolve counts
+    ''' as no answer (it throws a PingException, or under Mono a SocketException).
+    ''' </summary>
+    Private Sub PingHost(ByVal Address As String)
+        Dim Answered As Boolean = False
+        Try
+            Using Pinger As New System.Net.NetworkInformation.Ping()
+                Answered = Pinger.Send(Address, 2000).Status = System.Net.NetworkInformation.IPStatus.Success
+            End Using
+        Catch ex As Exception
+        End Try
+        MessageBox.Show(Address & If(Answered, " answered.", " did not answer."), "Ping")
     End Sub
 #End Region
 

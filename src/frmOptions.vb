@@ -47,7 +47,20 @@ Partial Public Class frmOptions
     ''' MyConstructor runs, and before EnableConfigurationChanges reads it.
     ''' </summary>
     Private _isEnabledMode As Boolean = (SystemNotFound <> 0)
-    Private _validator As RenleTro.Windows.Forms.FormValidator
+    Private _validator As NorthernApex.Windows.Forms.FormValidator
+
+    Private Const IntegerNotFound As Byte = Byte.MaxValue
+    Private Const SystemNotFound As Integer = 0
+    Private Const c_TIP_SettingsStores_InPlaceState As Integer = 0
+    Private Const c_TIP_SettingsStores_PanelInputArea As Integer = 0
+
+    ''' <summary>
+    ''' The fore colors of the menu buttons.
+    ''' </summary>
+    Private NotInheritable Class Colors
+        Public Shared ReadOnly DefaultForeColor As Color = SystemColors.ControlText
+        Public Shared ReadOnly SelectedForeColor As Color = Color.Blue
+    End Class
 
 #End Region
 
@@ -75,14 +88,14 @@ Partial Public Class frmOptions
         EnableConfigurationChanges(_isEnabledMode)
 
         'set any graphics
-        btnOK.Image = RenleTro.My.Resources.Graphics.Actions.ok_button_green
-        btnCancel.Image = RenleTro.My.Resources.Graphics.Actions.gnome_window_close
+        btnOK.Image = NorthernApex.My.Resources.Graphics.Actions.ok_button_green
+        btnCancel.Image = NorthernApex.My.Resources.Graphics.Actions.gnome_window_close
 
         ' The menu buttons get their 16x16 images in code at construction, not from designer
         ' resources, so replacing an image means changing these lines.
-        btnGeneral.Image = RenleTro.My.Resources.Graphics.Portal.Menu16X16.cog
-        btnRFIDReader.Image = RenleTro.My.Resources.Graphics.Portal.Menu16X16.antenna
-        btnSecurity.Image = RenleTro.My.Resources.Graphics.Portal.Menu16X16.lock_2
+        btnGeneral.Image = NorthernApex.My.Resources.Graphics.Portal.Menu16X16.cog
+        btnRFIDReader.Image = NorthernApex.My.Resources.Graphics.Portal.Menu16X16.antenna
+        btnSecurity.Image = NorthernApex.My.Resources.Graphics.Portal.Menu16X16.lock_2
 
         'setup the Tablet Ink Pad instace to be used in the dialog
         _textInputPanel = New Microsoft.Ink.TextInput.TextInputPanel
@@ -97,6 +110,24 @@ Partial Public Class frmOptions
             .PanelInputArea = c_TIP_SettingsStores_PanelInputArea
         End With
 
+    End Sub
+
+    ''' <summary>
+    ''' With False the dialog is view-only: the fields on its pages and OK are disabled.
+    ''' </summary>
+    Private Sub EnableConfigurationChanges(ByVal Enabled As Boolean)
+        For Each Page As TabPage In tbcPanels.TabPages
+            For Each Ctrl As Control In Page.Controls
+                Ctrl.Enabled = Enabled
+            Next
+        Next
+        btnOK.Enabled = Enabled
+    End Sub
+
+    Private Sub OnInPlaceVisibilityChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub OnInPlaceStateChanged(ByVal sender As Object, ByVal e As EventArgs)
     End Sub
 
 #End Region

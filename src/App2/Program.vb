@@ -79,7 +79,7 @@ Namespace Global.App2
         End Sub
 
         Protected Overrides Sub OnCreateMainForm()
-            MyBase.MainForm = New frmMainMDIForm()
+            MyBase.MainForm = New frmMain()
         End Sub
 
         ''' <summary>
