@@ -243,10 +243,14 @@ Public Class SystemManager
   End Function
 
   ''' <summary>
-  ''' The reader's address changed. Queued like the other settings changes.
+  ''' The reader's address changed. ReadTagStart drops the reader's connection, so its next pass
+  ''' connects to the new address; without a connection the next attempt takes it anyway.
   ''' </summary>
   Public Sub ReconnectReader()
-    Call SignalEvent(SysEventCode.RFIDConnectionChanged, Nothing)
+    mReaderCtrl.IPAddress = App.Configuration.ReaderAddress
+    If (mReaderCtrl.IsConnected) Then
+      Call mReaderCtrl.StartReadTag(0)
+    End If
   End Sub
 
   ''' <summary>
@@ -379,9 +383,6 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
-
-                Case SysEventCode.RFIDConnectionChanged
-                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Idle
@@ -400,9 +401,6 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
-
-                Case SysEventCode.RFIDConnectionChanged
-                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Running
@@ -421,9 +419,6 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
-
-                Case SysEventCode.RFIDConnectionChanged
-                  Call HandleRFIDConnectionChanged()
               End Select
 
             Case RunState.Fault
@@ -442,9 +437,6 @@ Public Class SystemManager
 
                 Case SysEventCode.ReaderSettingsChanged
                   Call HandleReaderSettingsChanged()
-
-                Case SysEventCode.RFIDConnectionChanged
-                  Call HandleRFIDConnectionChanged()
               End Select
 
           End Select
@@ -612,17 +604,6 @@ Public Class SystemManager
     Call mReaderCtrl.StopInventory()
     CreateReaderConfig()
     Call mReaderCtrl.StartInventory(0)
-  End Sub
-
-  ''' <summary>
-  ''' ReadTagStart drops the reader's connection, so the reader's next pass connects to the new
-  ''' address. Without a connection the next attempt takes the new address anyway.
-  ''' </summary>
-  Protected Sub HandleRFIDConnectionChanged()
-    mReaderCtrl.IPAddress = App.Configuration.ReaderAddress
-    If (mReaderCtrl.IsConnected) Then
-      Call mReaderCtrl.StartReadTag(0)
-    End If
   End Sub
 
   Protected Sub HandleHostIPAddressChanged()

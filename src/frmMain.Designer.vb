@@ -349,8 +349,8 @@ Partial Class frmMain
         Me.Controls.Add(Me.lblStationNumberValue)
         Me.Controls.Add(Me.lblCoreStatus)
         Me.Controls.Add(Me.lblReaderStatus)
-        Me.Controls.Add(Me.RenleTroRFIDLogo225x1331)
         Me.Controls.Add(Me.btnMenu)
+        Me.Controls.Add(Me.RenleTroRFIDLogo225x1331)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "frmMain"

@@ -47,9 +47,9 @@ Public Class OptionsTests
         Dim Xml As String = File.ReadAllText(SettingsFile)
         StringAssert.Contains("<ReaderAddress>127.0.0.1</ReaderAddress>", Xml)
         StringAssert.Contains("<Enabled_TX_Antennas>1111</Enabled_TX_Antennas>", Xml)
-        File.WriteAllText(SettingsFile, Xml.Replace("127.0.0.1", "10.1.2.3"))
+        File.WriteAllText(SettingsFile, Xml.Replace("127.0.0.1", "127.0.0.3"))
         App.Initialize()
-        Assert.AreEqual("10.1.2.3", App.Configuration.ReaderAddress)
+        Assert.AreEqual("127.0.0.3", App.Configuration.ReaderAddress)
         Assert.AreEqual(AppConfiguration.default_RG900TxPowerdBm, App.Configuration.RG900_Tx_Power_dBm)
     End Sub
 
@@ -61,7 +61,7 @@ Public Class OptionsTests
             Field(Frm, "txtRG900TxPower_dBm").Text = "25"
             Field(Frm, "txtRxSensitivity").Text = "-70"
             Field(Frm, "cbAnt3").Checked = False
-            Field(Frm, "txtRFIDIPAddressValue").Text = "10.0.0.9"
+            Field(Frm, "txtRFIDIPAddressValue").Text = "127.0.0.9"
             Invoke(Frm, "OnOkClicked")
             Assert.AreEqual(DialogResult.OK, Frm.DialogResult)
         End Using
@@ -69,7 +69,7 @@ Public Class OptionsTests
         Assert.AreEqual(25.0, App.Configuration.RG900_Tx_Power_dBm)
         Assert.AreEqual(-70, App.Configuration.RX_sensitivity_dBm)
         Assert.AreEqual("1101", App.Configuration.Enabled_TX_Antennas)
-        Assert.AreEqual("10.0.0.9", App.Configuration.ReaderAddress)
+        Assert.AreEqual("127.0.0.9", App.Configuration.ReaderAddress)
     End Sub
 
     <Test>

@@ -69,6 +69,7 @@ Public Class SystemManagerTests
 
     <SetUp>
     Public Sub SetUp()
+        File.Delete(DataFile("VisibilityPortal.xml"))
         App.Initialize()
         File.Delete(DataFile("CoreRecord.txt"))
         File.Delete(DataFile("ProdCount.dat"))
