@@ -194,6 +194,8 @@ Public Class LLRPControlTests
     <Test>
     Public Sub LostLink_IsNoticedAndTheReaderReconnected()
         Connect()
+        ' The link is checked when the controller's wait times out; let it reach that wait first.
+        Thread.Sleep(500)
 
         mLink.Close()
 

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-<TestFixture, Apartment(ApartmentState.STA)>
+<TestFixture, Apartment(ApartmentState.STA), Order(1)>
 Public Class OptionsTests
     Private ReadOnly SettingsFile As String = Path.Combine(App2.BitStringUtil.GetDataFolderPath(), "VisibilityPortal.xml")
 
