@@ -613,7 +613,7 @@ Public Class SystemManager
   Protected Sub HandleRFIDStatusChange(ByVal IsConnected As Boolean)
     If (mReaderCtrl.IsStarted) Then
       ' The host is created lazily, on the first report of a started reader, because it needs the
-      ' reader's UnitType.
+      ' reader's ModeName.
       If (mHostCtrl Is Nothing) Then
         Call CreateHost(mReaderCtrl.ModeName)
       End If

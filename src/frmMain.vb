@@ -168,7 +168,7 @@ Public Class frmMain
                 Dim compare As Integer = String.Compare(oldInfo3, App.Configuration.Info3, False)
 
                 ' The comparisons are case-sensitive, so a change in letter case alone still
-                ' triggers RevertConfiguration.
+                ' triggers SetRFIDConfigurationChanged.
                 If oldStatusWindow <> App.Configuration.RG900_Tx_Power_dBm OrElse
                  oldCountRefresh <> App.Configuration.RX_sensitivity_dBm OrElse
                  String.Compare(oldInfo1, App.Configuration.Enabled_TX_Antennas, False) <> 0 Then
