@@ -960,11 +960,13 @@ Partial Public Class LLRPControl
                 Else
                     'Handle all of the Command events
                     WakeCtr = 0
-                    ' Commands are drained completely before any tag report, so a stop request
-                    ' takes effect ahead of pending reads.
-                    Do While (Not mCommandQueue.IsEmpty)
+                    ' Commands are drained before any tag report, so a stop request takes effect
+                    ' ahead of pending reads. A ReadTagStart that dropped the link ends the pass:
+                    ' the next one reconnects and the commands still queued run on the new link.
+                    Do While ((mLLRPComm IsNot Nothing) AndAlso (Not mCommandQueue.IsEmpty))
                         Me.HandleCtrlEvent(mCommandQueue.Dequeue())
                     Loop
+                    If (mLLRPComm Is Nothing) Then Continue Do
 
                     'Handle any received tag reports
                     Do While ((Not mTagEventQueue.IsEmpty) AndAlso (WakeCtr <= 8))
@@ -1026,7 +1028,7 @@ Partial Public Class LLRPControl
                 ' re-runs InitDevice.
                 Me.Cleanup()
 
-            Case (CtrlEventId.ReadTagStop)     'V.2.7
+            Case (CtrlEventId.ReadTagStop)
                 Me.HandleCancelReadTagRequest(CtrlEvent.Data)
 
         End Select
@@ -1228,7 +1230,7 @@ Partial Public Class LLRPControl
     ''' values are kept in the units of TxPowerList and RxSensitivityList. One AntennaControl per
     ''' antenna, at the power SetReaderConfiguration sets.
     ''' </summary>
-    Protected Function GetRegulatoryCapabilities() As Boolean     'V.2.7
+    Protected Function GetRegulatoryCapabilities() As Boolean
         Dim Res As Message = Nothing
         Dim Err As ERROR_MESSAGE = Nothing
         mLLRPComm.SendMessage(New GET_READER_CAPABILITIES(0), Res, Err)
@@ -1332,7 +1334,7 @@ Partial Public Class LLRPControl
     ''' Closes the connection with the close-connection message; False, logged, without an
     ''' acknowledgement.
     ''' </summary>
-    Private Function Disconnect() As Boolean     'V.2.7
+    Private Function Disconnect() As Boolean
         Dim Res As Message = Nothing
         Dim Err As ERROR_MESSAGE = Nothing
         mLLRPComm.SendMessage(New CLOSE_CONNECTION(0), Res, Err)

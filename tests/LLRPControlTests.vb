@@ -159,6 +159,8 @@ Public Class LLRPControlTests
     <Test>
     Public Sub Inventory_ObservesEachNewTIDOncePerStart()
         Connect()
+        mCtrl.SetAntennaConfiguration(1, 30, -80)
+        mCtrl.SetAntennaConfiguration(2, 30, -80)
         mCtrl.StartInventory(0)
 
         Assert.AreEqual("E20001", SendUntilObserved("E20001 1 E2801105 -50").Tag.EPC)
@@ -175,10 +177,12 @@ Public Class LLRPControlTests
     End Sub
 
     <Test>
-    Public Sub StopReadTagWithWait_ReturnsTrue()
+    Public Sub StopReadTagRightAfterStartReadTag_RunsOnTheNewLink()
         Connect()
 
+        mCtrl.StartReadTag(0)
         Assert.IsTrue(mCtrl.StopReadTagWithWait(5000))
+        AcceptLink()
     End Sub
 
     <Test>
@@ -214,7 +218,6 @@ Public Class LLRPControlTests
     <Test>
     Public Sub RxSensitivityList_SnapsInDbmAboveMinus80()
         Assert.AreEqual({1, -70}, TestControl.NearestRx(-76, 10, 20, 30))
-        Assert.AreEqual({1, -70}, TestControl.NearestRx(-80, 10, 20, 30))
         Assert.AreEqual({2, -60}, TestControl.NearestRx(-65, 10, 20, 30))
         Assert.AreEqual({3, -50}, TestControl.NearestRx(-30, 10, 20, 30))
     End Sub

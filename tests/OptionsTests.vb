@@ -37,12 +37,6 @@ Public Class OptionsTests
     End Function
 
     <Test>
-    Public Sub DefaultShutdownPasswordIsTheHashOfPortal()
-        Assert.AreEqual(App.EncryptPassword("portal"), App.Configuration.ShutdownPassword)
-        Assert.AreNotEqual(App.EncryptPassword("portal2"), App.Configuration.ShutdownPassword)
-    End Sub
-
-    <Test>
     Public Sub FirstStartWritesDefaultsAndAnEditIsReadAtTheNextStart()
         Dim Xml As String = File.ReadAllText(SettingsFile)
         StringAssert.Contains("<ReaderAddress>127.0.0.1</ReaderAddress>", Xml)

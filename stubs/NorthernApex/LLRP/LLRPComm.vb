@@ -7,9 +7,10 @@
 '     <EPC hex> [<antenna 1-4> [<serialized TID hex> [<peak RSSI dBm>]]]
 '     e.g.  E2003412AB 2 E2801105200074E1 -55
 ' separated by spaces. The EPC is whole bytes, the TID whole 16-bit words. Left out, the antenna
-' is 1, the TID empty and the RSSI 0. While an ROSpec is added and enabled, each sighting is
-' reported as an RO_ACCESS_REPORT with one TagReportData; a line that can't be read is logged and
-' dropped. When the reader closes the connection, IsConnected turns False.
+' is 1, the TID empty and the RSSI 0. While an ROSpec is added and enabled, each sighting on an
+' antenna of its AISpec is reported as an RO_ACCESS_REPORT with one TagReportData; a sighting on
+' any other antenna is dropped, as the reader would not have seen it, and so is a line that can't
+' be read, which is logged. When the reader closes the connection, IsConnected turns False.
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Threading
@@ -200,7 +201,9 @@ Namespace Global.NorthernApex.RFID.EPCglobal.LLRP
                 Return
             End Try
 
-            If (mROSpecEnabled) Then
+            ' Only the antennas in the enabled ROSpec's AISpec take part in the inventory
+            Dim Spec As ROSpec = mROSpec
+            If (mROSpecEnabled AndAlso (Spec IsNot Nothing) AndAlso Spec.SubParameters.OfType(Of AISpec)().Any(Function(AI) AI.AntennaIDs.Contains(Report.TagReportData(0).AntennaID))) Then
                 RaiseEvent OnROAccessReportReceived(Me, Report)
             End If
         End Sub
