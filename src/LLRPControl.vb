@@ -377,7 +377,8 @@ Partial Public Class LLRPControl
                     Dim RxSens As UInt16 = Enumerator.Key
 
                     If (RxSens > LookupRxSensitivity) Then
-                        If ((LookupRxSensitivity - LastRxSens) < (RxSens - LookupRxSensitivity)) Then
+                        ' Below the lowest key there is no lower entry to take.
+                        If ((RxSens > mRxSensitivityAndIndex.Keys(0)) AndAlso ((LookupRxSensitivity - LastRxSens) < (RxSens - LookupRxSensitivity))) Then
                             RxSensitivityIndex = LastIndex
                             RxSensitivity = LastRxSens
                         Else
@@ -511,7 +512,8 @@ Partial Public Class LLRPControl
                     Dim PwrValue As UInt16 = Enumerator.Key
 
                     If (PwrValue > LookupTxPower) Then
-                        If ((LookupTxPower - LastTxPower) < (PwrValue - LookupTxPower)) Then
+                        ' Below the lowest key there is no lower entry to take.
+                        If ((PwrValue > mTxPowerAndIndex.Keys(0)) AndAlso ((LookupTxPower - LastTxPower) < (PwrValue - LookupTxPower))) Then
                             TxPowerIndex = LastIndex
                             TxPower = LastTxPower
                         Else
@@ -960,13 +962,11 @@ Partial Public Class LLRPControl
                 Else
                     'Handle all of the Command events
                     WakeCtr = 0
-                    ' Commands are drained before any tag report, so a stop request takes effect
-                    ' ahead of pending reads. A ReadTagStart that dropped the link ends the pass:
-                    ' the next one reconnects and the commands still queued run on the new link.
-                    Do While ((mLLRPComm IsNot Nothing) AndAlso (Not mCommandQueue.IsEmpty))
+                    ' Commands are drained completely before any tag report, so a stop request
+                    ' takes effect ahead of pending reads.
+                    Do While (Not mCommandQueue.IsEmpty)
                         Me.HandleCtrlEvent(mCommandQueue.Dequeue())
                     Loop
-                    If (mLLRPComm Is Nothing) Then Continue Do
 
                     'Handle any received tag reports
                     Do While ((Not mTagEventQueue.IsEmpty) AndAlso (WakeCtr <= 8))
@@ -1024,9 +1024,7 @@ Partial Public Class LLRPControl
                 Me.SetState(CtrlState.Idle)
 
             Case (CtrlEventId.ReadTagStart)
-                ' ReadTagStart drops the connection; the next pass of ThreadMain reconnects and
-                ' re-runs InitDevice.
-                Me.Cleanup()
+                Me.HandleReadTagStart()
 
             Case (CtrlEventId.ReadTagStop)
                 Me.HandleCancelReadTagRequest(CtrlEvent.Data)
@@ -1213,7 +1211,7 @@ Partial Public Class LLRPControl
                         Case (IdentificationType.MACAddress_0)
                             mId = ArrayEx.AsString(ID.ReaderID.ToArray(), "", ":")
                         Case (IdentificationType.EPC_1)
-                            mId = String.Format("EPC:{0}", ID.ReaderID.Count * 8, ArrayEx.AsString(ID.ReaderID.ToArray(), "", ""))
+                            mId = String.Format("EPC:{1}", ID.ReaderID.Count * 8, ArrayEx.AsString(ID.ReaderID.ToArray(), "", ""))
                         Case Else
                             mId = ArrayEx.AsString(ID.ReaderID.ToArray())
                     End Select

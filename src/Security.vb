@@ -88,10 +88,10 @@ Public Module Security
     ''' </summary>
     ''' <param name="PlainTextString">A raw, unencrypted string to be encrypted.</param>
     ''' <returns>An encrypted string.</returns>
-    ''' <remarks>Uses SHA1.</remarks>
+    ''' <remarks>Uses RIPEMD160.</remarks>
     Public Function EncryptStringHMACRIPEMD160(ByVal PlainTextString As String, ByVal Salt As String) As String
 
-        Dim HashProvider As HMACSHA1 = New HMACSHA1(System.Text.Encoding.UTF8.GetBytes(Salt))
+        Dim HashProvider As HMACRIPEMD160 = New HMACRIPEMD160(System.Text.Encoding.UTF8.GetBytes(Salt))
         Return EncryptStringBase(HashProvider, PlainTextString)
 
     End Function
@@ -155,9 +155,11 @@ Public Module Security
     ''' <param name="PlainTextString">A raw, unencrypted string to be encrypted.</param>
     ''' <returns>An encrypted string.</returns>
     Private Function EncryptStringBase(ByVal HashProvider As HashAlgorithm, ByVal PlainTextString As String) As String
-        Dim ByteSourceText As Byte() = System.Text.Encoding.UTF8.GetBytes(PlainTextString)
-        Dim ByteHash As Byte() = HashProvider.ComputeHash(ByteSourceText)
-        Return System.Convert.ToBase64String(ByteHash)
+        Using HashProvider
+            Dim ByteSourceText As Byte() = System.Text.Encoding.UTF8.GetBytes(PlainTextString)
+            Dim ByteHash As Byte() = HashProvider.ComputeHash(ByteSourceText)
+            Return System.Convert.ToBase64String(ByteHash)
+        End Using
     End Function
 
 #End Region

@@ -243,13 +243,13 @@ Public Class SystemManager
   End Function
 
   ''' <summary>
-  ''' The reader's address changed. ReadTagStart drops the reader's connection, so its next pass
-  ''' connects to the new address; without a connection the next attempt takes it anyway.
+  ''' The reader's address changed. Stopped, the reader control drops its connection, and started
+  ''' again it connects to the new address; without a connection the next attempt takes it anyway.
   ''' </summary>
   Public Sub ReconnectReader()
     mReaderCtrl.IPAddress = App.Configuration.ReaderAddress
-    If (mReaderCtrl.IsConnected) Then
-      Call mReaderCtrl.StartReadTag(0)
+    If (mReaderCtrl.IsConnected AndAlso mReaderCtrl.Stop(5000)) Then
+      Call mReaderCtrl.Start()
     End If
   End Sub
 
@@ -265,11 +265,14 @@ Public Class SystemManager
   End Sub
 
   ''' <summary>
-  ''' Resets both the in-memory count and the stored file.
+  ''' Resets both the in-memory count and the stored file. Called from the UI thread, so it takes the
+  ''' lock that HandleTagRead holds while it counts a tag.
   ''' </summary>
   Public Sub ProductionClear()
-    mCurProdCount = 0
-    Call WriteProductionCount(0)
+    SyncLock ProdCountData
+      mCurProdCount = 0
+      Call WriteProductionCount(0)
+    End SyncLock
   End Sub
 
 #End Region
@@ -367,7 +370,7 @@ Public Class SystemManager
           ' A state with no Case here, and any event code not listed under a state, gets no
           ' handler. The event is still dequeued and reported through EventProcessed.
           Select Case (mCurState)
-            Case RunState.Startup
+            Case RunState.Startup, RunState.ReaderFault
               Select Case (Ev.EventCode)
                 Case SysEventCode.AuthenticationChanged
                   Call HandleAuthChange(CType(Ev.Data, AuthenticationReply))
@@ -660,12 +663,14 @@ Public Class SystemManager
       If (mCurState = RunState.Fault) Then
         Call SetState(RunState.Running)
       End If
-      mCurProdCount += 1
+      SyncLock ProdCountData
+        mCurProdCount += 1
 
-      Call WriteProductionCount(mCurProdCount)
+        Call WriteProductionCount(mCurProdCount)
+      End SyncLock
 
     ElseIf (mHostCtrl.AuthenticationStatus <> AuthenticationStatus.WantToBeOnLine) Then
-      Call SetState(RunState.ReaderFault)
+      Call SetState(RunState.Fault)
     End If
 
   End Sub

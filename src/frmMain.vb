@@ -247,7 +247,7 @@ Public Class frmMain
             End If
         Catch ex As Exception
             ' Log exceptions that may occur if the UI is closing during this event
-            Logger.Log(LogLevel.Error, "Exception in frmMain.frmMain_TagObserved: {0}")
+            Logger.Log(LogLevel.Error, "Exception in frmMain.frmMain_TagObserved: {0}", ex)
         End Try
     End Sub
 #End Region

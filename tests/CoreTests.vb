@@ -21,6 +21,12 @@ Public Class CoreTests
         Assert.AreEqual("EPC:AB01 Ant:2 RSSI:-50", Act.ToString())
     End Sub
 
+    ' RFC 2286's second HMAC-RIPEMD160 case, in Base64.
+    <Test>
+    Public Sub HMACRIPEMD160_MatchesTheRFCTestCase()
+        Assert.AreEqual("3abAITpIWp4k9HQgZKfwM7Q8QGk=", Security.EncryptStringHMACRIPEMD160("what do ya want for nothing?", "Jefe"))
+    End Sub
+
     ' A stop that no controller thread confirms times out and leaves a warning in the log file,
     ' with the listener frmMain sets up (level Info).
     <Test>

@@ -177,12 +177,16 @@ Public Class LLRPControlTests
     End Sub
 
     <Test>
-    Public Sub StopReadTagRightAfterStartReadTag_RunsOnTheNewLink()
+    Public Sub StartReadTag_ReadsOnTheSameLinkUntilStopReadTagWithWait()
         Connect()
+        mCtrl.SetAntennaConfiguration(1, 30, -80)
 
         mCtrl.StartReadTag(0)
+        Assert.AreEqual("E20003", SendUntilObserved("E20003 1 E2801107 -50").Tag.EPC)
         Assert.IsTrue(mCtrl.StopReadTagWithWait(5000))
-        AcceptLink()
+        mWriter.WriteLine("E20004 1 E2801108 -50")
+        Assert.IsFalse(mTags.TryTake(Nothing, 500))
+        Assert.AreEqual(0, mStatus.Count, "the link was dropped")
     End Sub
 
     <Test>

@@ -54,6 +54,23 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ' Rule: after an unhandled exception, answering Yes to "continue running?" clears the exit flag.
+    <Test>
+    Public Sub UnhandledException_YesKeepsTheApplication()
+        Dim AppType As Type = GetType(frmMain).Assembly.GetType("App2.MainApplication")
+        Dim Args As New ApplicationServices.UnhandledExceptionEventArgs(True, New Exception("test"))
+        Using Answerer As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler Answerer.Tick, Sub()
+                                          For Each Dlg As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is frmMain).ToList()
+                                              Dlg.Controls.OfType(Of Button)().First(Function(B) B.Text = "Yes").PerformClick()
+                                          Next
+                                      End Sub
+            Answerer.Start()
+            AppType.GetMethod("OnUnhandledException", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Activator.CreateInstance(AppType), {Args})
+        End Using
+        Assert.IsFalse(Args.ExitApplication)
+    End Sub
+
     ' Job: Quit asks for the password; a wrong one shows the message and the window stays, the
     ' right one closes it and stops the SystemManager.
     <Test>

@@ -161,6 +161,19 @@ Public Class SystemManagerTests
         mMgr.ReconnectReader()
         AcceptReader()
         Assert.IsTrue(WaitFor(Function() mMgr.State = SystemManager.RunState.Running))
+
+        ' Connected, it drops the link and connects to the new address.
+        Dim Second As New TcpListener(IPAddress.Parse("127.0.0.2"), 5084)
+        Second.Start()
+        Try
+            App.Configuration.ReaderAddress = "127.0.0.2"
+            mMgr.ReconnectReader()
+            Dim Accept As Task(Of TcpClient) = Second.AcceptTcpClientAsync()
+            Assert.IsTrue(Accept.Wait(10000), "the reader control did not connect to the new address")
+            Accept.Result.Close()
+        Finally
+            Second.Stop()
+        End Try
     End Sub
 
     ' Rule: the Core refuses an empty user name; the manager never runs and sends no tag.
@@ -174,6 +187,27 @@ Public Class SystemManagerTests
         Thread.Sleep(500)
 
         CollectionAssert.DoesNotContain(mMgr.States, SystemManager.RunState.Running)
+        Assert.AreEqual(0, RecordLines().Length)
+    End Sub
+
+    ' Rule: a Core that refuses the station's log-on faults the reader; the reader back, with the
+    ' station known, runs again, and a tag that the Core then refuses faults the station.
+    <Test>
+    Public Sub ReaderFaultLeftOnReaderBackAndARefusedTagFaults()
+        StartManager()
+        AcceptReader()
+        Assert.IsTrue(WaitFor(Function() mMgr.State = SystemManager.RunState.Running))
+
+        App.Configuration.HostUserName = ""
+        mMgr.SetHostIPAddressChanged()
+        Assert.IsTrue(WaitFor(Function() mMgr.State = SystemManager.RunState.ReaderFault))
+        mMgr.ReaderConnection(True)
+        Assert.IsTrue(WaitFor(Function() mMgr.State = SystemManager.RunState.Running))
+
+        Assert.IsTrue(WaitFor(Function()
+                                  mWriter.WriteLine("E20000000000000000000005 1 E2801105200000000005")
+                                  Return WaitFor(Function() mMgr.State = SystemManager.RunState.Fault, 300)
+                              End Function), "a refused tag did not fault the station")
         Assert.AreEqual(0, RecordLines().Length)
     End Sub
 

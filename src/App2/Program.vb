@@ -105,6 +105,7 @@ Namespace Global.App2
 
         Protected Overrides Function OnUnhandledException(ByVal e As Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs) As Boolean
             Dim result As DialogResult = MessageBox.Show(String.Format("A fatal application error has occured:" & vbCrLf & vbCrLf & "{0}" & vbCrLf & vbCrLf & "Do you wish to continue running the application?", e.Exception.Message), "Unhandled Exception Has Occured", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
+            e.ExitApplication = (result = DialogResult.No)
 
             Return MyBase.OnUnhandledException(e)
         End Function
