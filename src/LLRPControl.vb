@@ -649,7 +649,7 @@ Partial Public Class LLRPControl
     Protected Const MIN_WAKEUP_INTERVAL_MS As Integer = 10000
     Protected Const MAX_WAKEUP_INTERVAL_MS As Integer = 60000
     Protected Const DEFAULT_WAKEUP_INTERVAL_MS As Integer = 60000
-    Protected mWasConnected As Boolean = CBool(0)      'V.2.4
+    Protected mWasConnected As Boolean = False      'V.2.4
 #End Region
 
 #Region "State"
@@ -724,7 +724,7 @@ Partial Public Class LLRPControl
             If (mLLRPComm IsNot Nothing) Then
                 IsConnected = mLLRPComm.IsConnected
             Else
-                IsConnected = CBool(False)
+                IsConnected = False
             End If
         End Get
     End Property
@@ -891,13 +891,13 @@ Partial Public Class LLRPControl
 
     'V.2.4
     Public Function StopReadTagWithWait(Optional ByVal Timeout_ms As Integer = 1500) As Boolean
-        Dim Ret As Boolean = CBool(0)
+        Dim Ret As Boolean = False
         Me.StopReadTag()
 
         ' Waits for mReadTagStopped and returns False with a warning after Timeout_ms (1500 ms by
         ' default).
-        If (mReadTagStopped.WaitOne(Timeout_ms, CBool(0))) Then
-            Ret = CBool(1)
+        If (mReadTagStopped.WaitOne(Timeout_ms, False)) Then
+            Ret = True
         Else
             Logger.LogWarning("<LLRPComm> Failed to terminate read")
         End If
@@ -917,11 +917,11 @@ Partial Public Class LLRPControl
 
     'V.2.4
     Public Function StopInventoryWithWait(Timeout_ms As Integer) As Boolean
-        Dim Ret As Boolean = CBool(0)
+        Dim Ret As Boolean = False
         Me.StopInventory()
 
-        If (mReadTagStopped.WaitOne(Timeout_ms, CBool(0))) Then
-            Ret = CBool(1)
+        If (mReadTagStopped.WaitOne(Timeout_ms, False)) Then
+            Ret = True
         Else
             Logger.LogWarning("<LLRPComm> Failed to terminate the inventory")
         End If
@@ -943,7 +943,7 @@ Partial Public Class LLRPControl
         WaitHandles(1) = mCommandQueue.EventDataAvailable
         WaitHandles(2) = mTagEventQueue.EventDataAvailable
 
-        Dim ThreadAbortRequested As Boolean = CBool(0)
+        Dim ThreadAbortRequested As Boolean = False
         Dim Idx As Integer = 0
         Dim WakeCtr As Integer = 0
 
@@ -951,8 +951,8 @@ Partial Public Class LLRPControl
             Try
                 ' Abort is checked first so a stop request is honored even while the reader is
                 ' unreachable.
-                If (Me.AbortRequestEvent.WaitOne(0, CBool(0))) Then
-                    ThreadAbortRequested = CBool(1)
+                If (Me.AbortRequestEvent.WaitOne(0, False)) Then
+                    ThreadAbortRequested = True
 
                 ElseIf (Not Me.IsConnected) Then
                     ' ConnectToReader sleeps 2 s after a failed attempt, which is what paces the
@@ -979,7 +979,7 @@ Partial Public Class LLRPControl
                     ' Sleeps until an abort, a command or a tag report arrives, and any of those
                     ' just loops back. Only a timeout after mWakeupInterval (60 s by default)
                     ' probes the link.
-                    Idx = WaitHandle.WaitAny(WaitHandles, mWakeupInterval, CBool(0))
+                    Idx = WaitHandle.WaitAny(WaitHandles, mWakeupInterval, False)
                     Select Case (Idx)
                         Case (0), (1), (2)
 
@@ -1045,7 +1045,7 @@ Partial Public Class LLRPControl
     Private Sub ConnectToReader()
         Me.SetState(CtrlState.Initializing)
 
-        Dim IsConnected As Boolean = CBool(0)
+        Dim IsConnected As Boolean = False
         ' An empty address skips the attempt and counts as a failure.
         If (Not String.IsNullOrEmpty(mIPAddress)) Then
             IsConnected = Me.ConnectToLLRPDevice(mIPAddress)
@@ -1062,8 +1062,8 @@ Partial Public Class LLRPControl
         ' The connection is reported as up only once InitDevice succeeds. A failed init drops the
         ' link through Cleanup, so the next pass starts from a fresh LLRPComm.
         If (Me.InitDevice()) Then
-            mWasConnected = CBool(1)        'V.2.4
-            RaiseEvent ConnectionStatusChanged(CBool(1))
+            mWasConnected = True        'V.2.4
+            RaiseEvent ConnectionStatusChanged(True)
 
             Me.SetState(CtrlState.Idle)
         Else
@@ -1096,7 +1096,7 @@ Partial Public Class LLRPControl
     ''' </summary>
     Private Sub Cleanup()
         'Warn the world and disconnect from reader
-        RaiseEvent ConnectionStatusChanged(CBool(0))
+        RaiseEvent ConnectionStatusChanged(False)
 
         If (mLLRPComm IsNot Nothing) Then
             ' Handlers are removed before the disconnect, so reports arriving during teardown no
@@ -1120,7 +1120,7 @@ Partial Public Class LLRPControl
     ''' mTxPowerList.
     ''' </summary>
     Protected Function InitDevice() As Boolean
-        Dim Success As Boolean = CBool(0)
+        Dim Success As Boolean = False
         ' Antenna count and controls are reset first so values from an earlier connection do not
         ' survive a failed init.
         mNumAntennas = 0
@@ -1169,14 +1169,14 @@ Partial Public Class LLRPControl
         Dim Res As Message = Nothing
         Dim Err As ERROR_MESSAGE = Nothing
         Dim IsSuccess As Boolean = mLLRPComm.SendMessage(Req, Res, Err)
-        Dim Ret As Boolean = CBool(0)
+        Dim Ret As Boolean = False
         ' Success needs a reply of the expected response type with M_Success. A reply of another
         ' type returns False without logging.
         If (Res IsNot Nothing) Then
             Dim AckRes As IMPINJ_ENABLE_EXTENSIONS_RESPONSE = TryCast(Res, IMPINJ_ENABLE_EXTENSIONS_RESPONSE)
             If (AckRes IsNot Nothing) Then
                 If (AckRes.LLRPStatus.StatusCode = StatusCode.M_Success) Then
-                    Ret = CBool(1)
+                    Ret = True
                 Else
                     Logger.LogError("<LLRPComm> LLRPControl: Failed to enable Impinj Extensions - Status:{0}", AckRes.LLRPStatus)
                 End If
@@ -1197,7 +1197,7 @@ Partial Public Class LLRPControl
         ' Failure here ends InitDevice before any spec is deleted.
         If (Not mLLRPComm.GetReaderConfig(GetReaderConfigRequestedData.Identification_, Params, 1, 0, 0)) Then
             Logger.LogError("<LLRPComm> LLRPControl: Failed to get Reader Capabilities")
-            Return CBool(0)
+            Return False
         End If
 
         ' Each Identification parameter overwrites mId. If none is present, mId keeps its previous
@@ -1219,7 +1219,7 @@ Partial Public Class LLRPControl
                 Case Else
             End Select
         Next
-        Return CBool(1)
+        Return True
     End Function
 
     ''' <summary>
@@ -1235,7 +1235,7 @@ Partial Public Class LLRPControl
         Dim CapRes As GET_READER_CAPABILITIES_RESPONSE = TryCast(Res, GET_READER_CAPABILITIES_RESPONSE)
         If (CapRes Is Nothing) Then
             Logger.LogError("<LLRPComm> LLRPControl: No reply on get reader capabilities")
-            Return CBool(0)
+            Return False
         End If
 
         mRdrCap = New ReaderCapabilities()
@@ -1276,15 +1276,15 @@ Partial Public Class LLRPControl
         For AntennaId As Integer = 1 To mNumAntennas
             mAntennaControlList(AntennaId) = New AntennaControl(AntennaId, mTxPowerList.GetTxPowerIndex(mTxPower_dBm), mTxPowerList.FindClosestTxPower(mTxPower_dBm))
         Next
-        Return CBool(1)
+        Return True
     End Function
 
     Protected Function SetReaderConfiguration() As Boolean
         Dim NotifySettings As ReaderEventNotificationSpec = New ReaderEventNotificationSpec()
-        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.GPI_0_event, CBool(1)))
-        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.GPO_1_event, CBool(1)))
-        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.Reader_Exception_Event_5, CBool(1)))
-        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.ROSpec_Event_2, CBool(1)))
+        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.GPI_0_event, True))
+        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.GPO_1_event, True))
+        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.Reader_Exception_Event_5, True))
+        NotifySettings.EventNotificationState.Add(New EventNotificationState(NotificationEventType.ROSpec_Event_2, True))
 
         ' mTxPower_dBm (29.0 by default) is snapped to the nearest table entry: 29.0 becomes 2900
         ' hundredths of a dBm before the lookup.
@@ -1295,25 +1295,25 @@ Partial Public Class LLRPControl
         Dim Antenna As AntennaConfiguration = New AntennaConfiguration(1)
         Antenna.RFReceiver.ReceiverSensitivity = New ReceiverSensitivity(1)
         Antenna.RFTransmitter.TransmitPower = New TransmitPower(1, 1, TxPowerIndex)
-        Dim C1G2InvCmd As C1G2InventoryCommand = New C1G2InventoryCommand(CBool(1))
+        Dim C1G2InvCmd As C1G2InventoryCommand = New C1G2InventoryCommand(True)
         C1G2InvCmd.SubParameters.Add(New C1G2SingulationControl())
         C1G2InvCmd.SubParameters.Add(New C1G2RFControl(0, 0, 1))             'V.1.0
         C1G2InvCmd.SubParameters.Add(New ImpinjInventorySearchMode(ImpinjInventorySearchType.Dual_Target_3))
         Antenna.AirProtocolInventoryCommandSettings.Add(C1G2InvCmd)
-        Dim ReaderConfigReq As SET_READER_CONFIG = New SET_READER_CONFIG(0, CBool(1))
+        Dim ReaderConfigReq As SET_READER_CONFIG = New SET_READER_CONFIG(0, True)
         ReaderConfigReq.SubParameters.Add(NotifySettings)
         ReaderConfigReq.SubParameters.Add(Antenna)
         Dim Res As Message = Nothing
         Dim Err As ERROR_MESSAGE = Nothing
         mLLRPComm.SendMessage(ReaderConfigReq, Res, Err)
-        Dim Ret As Boolean = CBool(0)
+        Dim Ret As Boolean = False
         ' Same rule as EnableImpinjExtensions: only a SET_READER_CONFIG_RESPONSE with M_Success
         ' counts.
         If (Res IsNot Nothing) Then
             Dim AckRes As SET_READER_CONFIG_RESPONSE = TryCast(Res, SET_READER_CONFIG_RESPONSE)
             If (AckRes IsNot Nothing) Then
                 If (AckRes.LLRPStatus.StatusCode = StatusCode.M_Success) Then
-                    Ret = CBool(1)
+                    Ret = True
                 Else
                     Logger.LogError("<LLRPComm> LLRPControl: Failed to set config - Status:{0}", AckRes.LLRPStatus)
                 End If
@@ -1339,10 +1339,10 @@ Partial Public Class LLRPControl
         Dim AckRes As CLOSE_CONNECTION_RESPONSE = TryCast(Res, CLOSE_CONNECTION_RESPONSE)
         If ((AckRes Is Nothing) OrElse (AckRes.LLRPStatus.StatusCode <> StatusCode.M_Success)) Then
             Logger.LogError("<LLRPComm> LLRPControl: No acknowledgement on close connection")
-            Return CBool(0)
+            Return False
         End If
 
-        Return CBool(1)
+        Return True
     End Function
 
     Protected Function DeleteAllSpecs() As Boolean      'V.1.3
@@ -1402,7 +1402,7 @@ Partial Public Class LLRPControl
         ' ResetDevice on InventoryStop.
         ROBoundarySpec.ROSpecStopTrigger = New ROSpecStopTrigger(ROSpecStopTriggerType.Null, 0)
         Dim AISpecStopTrigger As AISpecStopTrigger = New AISpecStopTrigger(AISpecStopTriggerType.Null, 0)               'V.1.0
-        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(CBool(1))               'V.1.0
+        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(True)               'V.1.0
         C1G2IC.SubParameters.Add(New C1G2SingulationControl())      'V.1.0
         C1G2IC.SubParameters.Add(New C1G2RFControl(0, 0, 1))             'V.1.0
         C1G2IC.SubParameters.Add(New ImpinjInventorySearchMode(ImpinjInventorySearchType.Dual_Target_3))         'V.1.0 SGv1.0
@@ -1440,7 +1440,7 @@ Partial Public Class LLRPControl
         TagContentSelector.EnableROSpecID = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableSpecIndex = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableTagSeenCount = 0    '0 = disabled    A.2.5.2
-        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(CBool(0), CBool(0))
+        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(False, False)
         TagContentSelector.SubParameters.Add(C1G2EPCMemorySelector)
         ImpinjTagReportContentSelector = New ImpinjTagReportContentSelector()
         ' Only this builder requests the serialized TID that HandleProductTags uses as the tag
@@ -1467,7 +1467,7 @@ Partial Public Class LLRPControl
         ROBoundarySpec.ROSpecStopTrigger = New ROSpecStopTrigger(ROSpecStopTriggerType.Null, 0)
         ' The AISpec stops after DurationTime_ms while the ROSpec stop trigger stays Null.
         Dim AISpecStopTrigger As AISpecStopTrigger = New AISpecStopTrigger(AISpecStopTriggerType.Duration, DurationTime_ms)               'V.1.0
-        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(CBool(1))               'V.1.0
+        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(True)               'V.1.0
         C1G2IC.SubParameters.Add(New C1G2SingulationControl())      'V.1.0
         C1G2IC.SubParameters.Add(New C1G2RFControl(0, 0, 1))             'V.1.0
         C1G2IC.SubParameters.Add(New ImpinjInventorySearchMode(ImpinjInventorySearchType.Dual_Target_3))         'V.1.0 SGv1.0
@@ -1500,7 +1500,7 @@ Partial Public Class LLRPControl
         TagContentSelector.EnableROSpecID = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableSpecIndex = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableTagSeenCount = 0    '0 = disabled    A.2.5.2
-        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(CBool(0), CBool(0))
+        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(False, False)
         TagContentSelector.SubParameters.Add(C1G2EPCMemorySelector)
         ROReportSpec = New ROReportSpec(ROReportTriggerType.Upon_N_Tags_Or_End_Of_AISpec_Or_End_Of_ROSpec, 1)
         ROReportSpec.SubParameters.Add(TagContentSelector)
@@ -1522,7 +1522,7 @@ Partial Public Class LLRPControl
         ' AISpecDurationTime_ms.
         ROBoundarySpec.ROSpecStopTrigger = New ROSpecStopTrigger(ROSpecStopTriggerType.Duration, ROSpecDuration_ms)
         Dim AISpecStopTrigger As AISpecStopTrigger = New AISpecStopTrigger(AISpecStopTriggerType.Duration, AISpecDurationTime_ms)               'V.1.0
-        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(CBool(1))               'V.1.0
+        Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(True)               'V.1.0
         C1G2IC.SubParameters.Add(New C1G2SingulationControl())      'V.1.0
         C1G2IC.SubParameters.Add(New C1G2RFControl(0, 0, 1))             'V.1.0
         C1G2IC.SubParameters.Add(New ImpinjInventorySearchMode(ImpinjInventorySearchType.Dual_Target_3))         'V.1.0
@@ -1555,7 +1555,7 @@ Partial Public Class LLRPControl
         TagContentSelector.EnableROSpecID = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableSpecIndex = 0          '0 = disabled    A.2.5.2
         TagContentSelector.EnableTagSeenCount = 0    '0 = disabled    A.2.5.2
-        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(CBool(0), CBool(0))
+        C1G2EPCMemorySelector = New C1G2EPCMemorySelector(False, False)
         TagContentSelector.SubParameters.Add(C1G2EPCMemorySelector)
         ROReportSpec = New ROReportSpec(ROReportTriggerType.Upon_N_Tags_Or_End_Of_AISpec_Or_End_Of_ROSpec, 1)
         ROReportSpec.SubParameters.Add(TagContentSelector)
@@ -1621,7 +1621,7 @@ Partial Public Class LLRPControl
         ' Wakes a caller blocked in StopInventoryWithWait or StopReadTagWithWait. The method
         ' returns True whatever ResetDevice reported.
         Dim Res As Boolean = mReadTagStopped.Set()
-        Return CBool(1)
+        Return True
     End Function
 
 #End Region
@@ -1685,7 +1685,7 @@ Partial Public Class LLRPControl
         mLLRPComm.DeleteAllSpecs(0)
         Dim Success As Boolean = mLLRPComm.DeleteAccessSpec(0)
         Dim Res As Boolean = mReadTagStopped.Set()
-        Return CBool(1)
+        Return True
     End Function
 #End Region
 

@@ -559,15 +559,15 @@ Public Class SystemManager
   ''' system thread.
   ''' </summary>
   Protected Sub mHostCtrl_ConnectionStatusChanged(ByVal sender As Object, ByVal IsConnected As Boolean)
-    Call SignalEvent(SysEventCode.HostStatusChanged, CType(IsConnected, Object))
+    Call SignalEvent(SysEventCode.HostStatusChanged, IsConnected)
   End Sub
 
   Public Sub mHostCtrl_AuthenticationChanged(ByVal sender As Object, ByVal AuthReply As AuthenticationReply)
-    Call SignalEvent(SysEventCode.AuthenticationChanged, CType(AuthReply, Object))
+    Call SignalEvent(SysEventCode.AuthenticationChanged, AuthReply)
   End Sub
 
   Private Sub mHostCtrl_StationLogOnChanged(ByVal sender As Object, ByVal Data As Station)
-    Call SignalEvent(SysEventCode.StationLogOnChanged, CType(Data, Object))
+    Call SignalEvent(SysEventCode.StationLogOnChanged, Data)
   End Sub
 #End Region
 
@@ -576,7 +576,7 @@ Public Class SystemManager
   ''' Runs on the reader control thread. It only queues the event, like the host handlers.
   ''' </summary>
   Protected Sub mReaderCtrl_ConnectionStatusChanged(ByVal IsConnected As Boolean)
-    Call Me.SignalEvent(SysEventCode.RFIDStatusChanged, CType(IsConnected, Object))
+    Call Me.SignalEvent(SysEventCode.RFIDStatusChanged, IsConnected)
   End Sub
 
   Public Sub mReaderCtrl_TagObserved(ByVal sender As Object, ByVal TagObs As TagObservation)
@@ -635,7 +635,7 @@ Public Class SystemManager
 
   Private Sub CreateHost(ByVal ReaderType As String)
     mHostCtrl = New HostControl(App.Configuration.HostUserName, App.Configuration.HostPassword, ReaderType)
-    Call mHostCtrl.EnableMsgXferLogging(CBool(App.Configuration.DetailedLoggingEnabled))
+    Call mHostCtrl.EnableMsgXferLogging(App.Configuration.DetailedLoggingEnabled)
     AddHandler mHostCtrl.ConnectionStatusChanged, AddressOf Me.mHostCtrl_ConnectionStatusChanged
     AddHandler mHostCtrl.AuthenticationChanged, AddressOf Me.mHostCtrl_AuthenticationChanged
     AddHandler mHostCtrl.StationLogOnChanged, AddressOf Me.mHostCtrl_StationLogOnChanged
@@ -686,7 +686,7 @@ Public Class SystemManager
 
     Dim AntennaEnabled As Boolean() = BitStringUtil.StringToBits(App.Configuration.Enabled_TX_Antennas)
 
-    For Idx As Integer = 0 To (Enumerable.Count(Of Boolean)(AntennaEnabled) - 1)
+    For Idx As Integer = 0 To (AntennaEnabled.Length - 1)
       If (AntennaEnabled(Idx)) Then
         ' Bit index is zero-based and antenna ports start at 1: index 0 configures port 1, index 2
         ' configures port 3. Every enabled port gets the same Tx power and Rx sensitivity.

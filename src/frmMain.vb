@@ -468,6 +468,6 @@ Public Class frmMain
 
     Private Sub DisplayTime()
         ' HH gives a 24-hour time.
-        Me.lblClockTime.Text = CType(Date.Now, Date).ToString("dddd MMM d, yyyy HH:mm:ss")
+        Me.lblClockTime.Text = Date.Now.ToString("dddd MMM d, yyyy HH:mm:ss")
     End Sub
 End Class

@@ -33,10 +33,10 @@ Partial Public Class frmOptions
     Private Sub OnSaveClicked(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The current password is trimmed before it is compared. The two new entries must match
         ' exactly, spaces included. Only the trimmed value is stored.
-        If Trim(txtPassword2Current.Text) = CType(App.Configuration, AppConfiguration).Password2 Then
+        If Trim(txtPassword2Current.Text) = App.Configuration.Password2 Then
             If txtPassword2New1.Text = txtPassword2New2.Text Then
-                CType(App.Configuration, AppConfiguration).Password2 = Trim(txtPassword2New1.Text)
-                CType(App.Configuration, AppConfiguration).Write()
+                App.Configuration.Password2 = Trim(txtPassword2New1.Text)
+                App.Configuration.Write()
                 ' The fields are cleared only after a successful write. If the passwords do not
                 ' match or the current one is wrong, the typed text stays.
                 txtPassword2Current.Text = Nothing
@@ -76,7 +76,7 @@ Partial Public Class frmOptions
     End Function
 
     Private Sub SaveToConfiguration()
-        Dim Config As AppConfiguration = CType(App.Configuration, AppConfiguration)
+        Dim Config As AppConfiguration = App.Configuration
         Config.SuppressHubLEDs = cbImpinjSuppressHubLEDs.Checked
         Config.UseNoDRMode = cbNoDRMode.Checked
         Config.RX_sensitivity_dBm = CInt(txtRxSensitivity.Text)
@@ -116,17 +116,17 @@ Partial Public Class frmOptions
     ''' <remarks></remarks>
     Private Sub BindValidationRules()
         'Load from configuration
-        _validator.BindConfig(cbImpinjSuppressHubLEDs, CType(App.Configuration, AppConfiguration).SuppressHubLEDs)
-        _validator.BindConfig(cbNoDRMode, CType(App.Configuration, AppConfiguration).UseNoDRMode)
+        _validator.BindConfig(cbImpinjSuppressHubLEDs, App.Configuration.SuppressHubLEDs)
+        _validator.BindConfig(cbNoDRMode, App.Configuration.UseNoDRMode)
 
         ' -100 and 100 are the bounds passed for receiver sensitivity.
-        _validator.BindConfig(txtRxSensitivity, CType(App.Configuration, AppConfiguration).RX_sensitivity_dBm, -100, 100, 0, CType(True, System.Boolean), CType(True, System.Boolean))
+        _validator.BindConfig(txtRxSensitivity, App.Configuration.RX_sensitivity_dBm, -100, 100, 0, True, True)
 
-        _validator.BindConfig(txtRG900TxPower_dBm, CType(App.Configuration, AppConfiguration).RG900_Tx_Power_dBm, -20, AppConfiguration.default_RG900TxPowerdBm, CType(True, System.Boolean), CType(True, System.Boolean))
+        _validator.BindConfig(txtRG900TxPower_dBm, App.Configuration.RG900_Tx_Power_dBm, -20, AppConfiguration.default_RG900TxPowerdBm, True, True)
 
 
         'Load antenna enabled values
-        mEnabledAntennas = App2.BitStringUtil.StringToBits(CType(App.Configuration, AppConfiguration).Enabled_TX_Antennas)
+        mEnabledAntennas = App2.BitStringUtil.StringToBits(App.Configuration.Enabled_TX_Antennas)
         ' Indexes 0 to 3 need at least four bits. A shorter array throws IndexOutOfRangeException.
         cbAnt1.Checked = mEnabledAntennas(0)
         cbAnt2.Checked = mEnabledAntennas(1)
