@@ -29,7 +29,6 @@ Public Class AppConfiguration
     Public Property DeviceName As String = ""
     Public Property ReaderPort As Integer = 5084
     Public Property ReaderTimeout As Double
-    Public Property Info3 As String = ""
 
     Protected Overrides Function OnCreateDefaultProvider(ByVal sectionName As String, ByVal configData As Object) As IConfigurationProvider
         Return New XmlFileConfigurationProvider(Of AppConfiguration)() With {

@@ -145,12 +145,9 @@ Partial Public Class LLRPControl
 
         'V.1.6
         Public Function SerializedTIDAsBytes() As Byte()
-            Dim Ret As Byte()
             Dim NewBW As New ByteWriter()
             NewBW.AddRange(Me.SerializedTID)
-            Ret = NewBW.ToByteArray()
-
-            Return Ret
+            Return NewBW.ToByteArray()
         End Function
 
         'V.2.4
@@ -1020,7 +1017,7 @@ Partial Public Class LLRPControl
 
             Case (CtrlEventId.InventoryStop)
                 ' HandleReadTagStop also signals mReadTagStopped for StopInventoryWithWait.
-                Dim WasStopped As Boolean = Me.HandleReadTagStop()
+                Me.HandleReadTagStop()
                 Me.SetState(CtrlState.Idle)
 
             Case (CtrlEventId.ReadTagStart)
@@ -1085,9 +1082,7 @@ Partial Public Class LLRPControl
         End If
 
         'Connect to the device
-        Dim SuccessfullyConnected As Boolean = mLLRPComm.Connect(IPAddress)
-
-        Return SuccessfullyConnected
+        Return mLLRPComm.Connect(IPAddress)
     End Function
 
     ''' <summary>
@@ -1107,7 +1102,7 @@ Partial Public Class LLRPControl
 
             If (mLLRPComm.IsConnected) Then
                 'Close the connection w/ Connection Close Message
-                Dim NoError As Boolean = Me.Disconnect()
+                Me.Disconnect()
                 mLLRPComm.Disconnect()
             End If
             mLLRPComm = Nothing
@@ -1168,7 +1163,7 @@ Partial Public Class LLRPControl
         Dim Req As New IMPINJ_ENABLE_EXTENSIONS(1)
         Dim Res As Message = Nothing
         Dim Err As ERROR_MESSAGE = Nothing
-        Dim IsSuccess As Boolean = mLLRPComm.SendMessage(Req, Res, Err)
+        mLLRPComm.SendMessage(Req, Res, Err)
         Dim Ret As Boolean = False
         ' Success needs a reply of the expected response type with M_Success. A reply of another
         ' type returns False without logging.
@@ -1346,9 +1341,8 @@ Partial Public Class LLRPControl
     End Function
 
     Protected Function DeleteAllSpecs() As Boolean      'V.1.3
-        Dim Ret As Boolean = mLLRPComm.DeleteAccessSpec(0)
-        ' Only the ROSpec deletion decides the result; the access spec result in Ret is not
-        ' returned.
+        mLLRPComm.DeleteAccessSpec(0)
+        ' Only the ROSpec deletion decides the result; the access spec result is not returned.
         Return mLLRPComm.DeleteAllSpecs(DEFAULT_WAKEUP_INTERVAL_MS)
     End Function
 
@@ -1608,19 +1602,17 @@ Partial Public Class LLRPControl
         mROSpec = Me.BuildROSpec()
         ' The spec is built Disabled and starts reading only once EnableROSpec succeeds. Only the
         ' enable result is returned.
-        Dim Ret As Boolean = mLLRPComm.AddROSpec(mROSpec)
-        Ret = mLLRPComm.EnableROSpec(mROSpec.ROSpecID)
-
-        Return Ret
+        mLLRPComm.AddROSpec(mROSpec)
+        Return mLLRPComm.EnableROSpec(mROSpec.ROSpecID)
     End Function
 
     Protected Function HandleReadTagStop() As Boolean
         'Shutdown tag read
-        Dim Ret As Boolean = Me.ResetDevice()
+        Me.ResetDevice()
 
         ' Wakes a caller blocked in StopInventoryWithWait or StopReadTagWithWait. The method
         ' returns True whatever ResetDevice reported.
-        Dim Res As Boolean = mReadTagStopped.Set()
+        mReadTagStopped.Set()
         Return True
     End Function
 
@@ -1639,8 +1631,7 @@ Partial Public Class LLRPControl
     ''' HandleTagRecordRead and update mTagMgr without an event.
     ''' </summary>
     Protected Sub HandleNewTagRecordRead(TagAct As TagActivity)
-        Dim NewTagRec As TagRecord = Nothing
-        NewTagRec = New TagRecord(TagAct)
+        Dim NewTagRec As New TagRecord(TagAct)
 
         NewTagRec.Status = TagRecord.TagStatus.Read
         Me.OnTagRead(TagAct)
@@ -1683,8 +1674,8 @@ Partial Public Class LLRPControl
     Protected Function HandleCancelReadTagRequest(ReadTagReq As LLRPControl.ReadTagRequest) As Boolean
         ' Deletes all ROSpecs and access specs, then signals waiters. Always returns True.
         mLLRPComm.DeleteAllSpecs(0)
-        Dim Success As Boolean = mLLRPComm.DeleteAccessSpec(0)
-        Dim Res As Boolean = mReadTagStopped.Set()
+        mLLRPComm.DeleteAccessSpec(0)
+        mReadTagStopped.Set()
         Return True
     End Function
 #End Region

@@ -79,7 +79,7 @@ Public Class frmMain
 
         ' Stop the SystemManager if we have one
         If Not mSystemManager Is Nothing Then
-            Dim Stopped As Boolean = mSystemManager.StopRunning(5000)
+            mSystemManager.StopRunning(5000)
         End If
 
         ' Let MyBase handle the event
@@ -162,10 +162,7 @@ Public Class frmMain
                 Dim oldCountRefresh As Integer = App.Configuration.RX_sensitivity_dBm
                 Dim oldInfo1 As String = App.Configuration.Enabled_TX_Antennas
                 Dim oldInfo2 As String = App.Configuration.ReaderAddress
-                Dim oldInfo3 As String = App.Configuration.Info3
-                Dim result As DialogResult = frmOpts.ShowDialog
-
-                Dim compare As Integer = String.Compare(oldInfo3, App.Configuration.Info3, False)
+                frmOpts.ShowDialog()
 
                 ' The comparisons are case-sensitive, so a change in letter case alone still
                 ' triggers SetRFIDConfigurationChanged.

@@ -49,7 +49,7 @@ Partial Public Class frmOptions
             Return
         End If
         ' The current password did not match. Nothing is written.
-        Dim result As DialogResult = MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
+        MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
     End Sub
 
 #Region "Handle saving / cancel"

@@ -53,13 +53,13 @@ Namespace Global.App2
                     If Instance.SplashScreen.InvokeRequired Then
                         ' Invoke runs this same method on the splash screen's thread, where
                         ' InvokeRequired is false and Close runs, and blocks until it returns.
-                        Dim n As Object = Instance.SplashScreen.Invoke(New MethodInvoker(AddressOf StartApplication))
+                        Instance.SplashScreen.Invoke(New MethodInvoker(AddressOf StartApplication))
                     Else
                         Instance.SplashScreen.Close()
                     End If
                 End If
             Catch ex As Exception
-                Dim s As DialogResult = MessageBox.Show(String.Format(StringResources.GetString(405), ex.Message))
+                MessageBox.Show(String.Format(StringResources.GetString(405), ex.Message))
             End Try
         End Sub
 
