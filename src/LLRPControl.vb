@@ -68,12 +68,12 @@ Partial Public Class LLRPControl
 
         'V.2.6
         Public Overrides Function ToString() As String
-            Dim StrBuilder As String = EventId.ToString()
+            Dim Ret As String = EventId.ToString()
             If (Data IsNot Nothing) Then
-                StrBuilder &= ": " & Data.ToString()
+                Ret &= ": " & Data.ToString()
             End If
 
-            Return StrBuilder
+            Return Ret
         End Function
     End Class
 
@@ -750,7 +750,7 @@ Partial Public Class LLRPControl
     End Property
 
     'V.1.5
-    Public ReadOnly Property ModeName As String
+    Public ReadOnly Property ModelName As String
         Get
             Select Case (mModelNameCode)
                 Case (0)
@@ -1577,13 +1577,13 @@ Partial Public Class LLRPControl
         Dim AC As AccessCommand = New AccessCommand()
         AC.SubParameters.Add(C1G2TagSpec)
         AC.SubParameters.Add(New C1G2Read(1, 2, C1G2MemoryBank.EPC_Memory, 2, 0))
-        Dim ROSpecStopTrigger As AccessReportSpec = New AccessReportSpec(AccessReportTriggerType.Whenever_ROReport_Is_Generated)
+        Dim ReportSpec As AccessReportSpec = New AccessReportSpec(AccessReportTriggerType.Whenever_ROReport_Is_Generated)
 
         'Assemble it all
         Dim Rec As AccessSpec = New AccessSpec(AccessSpecId, AntennaId, AirProtocols.EPCGlobalClass1Gen2, AccessSpecState.Disabled, ROSpecId)
         Rec.SubParameters.Add(ASST)
         Rec.SubParameters.Add(AC)
-        Rec.SubParameters.Add(ROSpecStopTrigger)
+        Rec.SubParameters.Add(ReportSpec)
 
         'Return it all
         Return Rec
@@ -1647,8 +1647,8 @@ Partial Public Class LLRPControl
     ''' </summary>
     Protected Sub HandleProductTags(TagList As List(Of TagActivity))
         For Each TagAct As TagActivity In TagList
-            If (mTagMgr.HasEPCTag(TagAct.SerializedTIDAsBytes())) Then
-                Me.HandleTagRecordRead(mTagMgr.GetNextTagRecord(TagAct.SerializedTIDAsBytes()), TagAct)
+            If (mTagMgr.HasTagWithTID(TagAct.SerializedTIDAsBytes())) Then
+                Me.HandleTagRecordRead(mTagMgr.GetTagRecordByTID(TagAct.SerializedTIDAsBytes()), TagAct)
             Else
                 Me.HandleNewTagRecordRead(TagAct)
             End If

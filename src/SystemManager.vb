@@ -224,7 +224,7 @@ Public Class SystemManager
   ''' <summary>
   ''' The one SystemManager of the program, created on first use.
   ''' </summary>
-  Public Shared Function SubscribeSystemManager() As SystemManager
+  Public Shared Function GetSystemManager() As SystemManager
     If (mSystemManager Is Nothing) Then
       mSystemManager = New SystemManager()
     End If
@@ -616,9 +616,9 @@ Public Class SystemManager
   Protected Sub HandleRFIDStatusChange(ByVal IsConnected As Boolean)
     If (mReaderCtrl.IsStarted) Then
       ' The host is created lazily, on the first report of a started reader, because it needs the
-      ' reader's ModeName.
+      ' reader's ModelName.
       If (mHostCtrl Is Nothing) Then
-        Call CreateHost(mReaderCtrl.ModeName)
+        Call CreateHost(mReaderCtrl.ModelName)
       End If
       ' always push to indicate reader was reconnected
       Call mHostCtrl.StartHost(True, True, IsConnected)

@@ -35,15 +35,15 @@ Public Class TagManager
     ''' <summary>
     ''' Whether a record holds the tag with these serialized TID bytes.
     ''' </summary>
-    Public Function HasEPCTag(ByVal TIDBytes As Byte()) As Boolean
-        Return (Me.GetNextTagRecord(TIDBytes) IsNot Nothing)
+    Public Function HasTagWithTID(ByVal TIDBytes As Byte()) As Boolean
+        Return (Me.GetTagRecordByTID(TIDBytes) IsNot Nothing)
     End Function
 
     ''' <summary>
     ''' The first record, in EPC order, whose tag has these serialized TID bytes; Nothing if none.
     ''' The records stay keyed by EPC, so this is a search.
     ''' </summary>
-    Public Function GetNextTagRecord(ByVal TIDBytes As Byte()) As TagRecord
+    Public Function GetTagRecordByTID(ByVal TIDBytes As Byte()) As TagRecord
         For Each TagRec As TagRecord In Me.Values
             If (TagRec.RFIDTag.SerializedTIDAsBytes().SequenceEqual(TIDBytes)) Then
                 Return TagRec

@@ -115,7 +115,7 @@ Public Class frmMain
         Me.tmrClockUpdate.Enabled = True
 
         ' Subscribe to relevant events for the PortalCore's SystemManager
-        mSystemManager = SystemManager.SubscribeSystemManager
+        mSystemManager = SystemManager.GetSystemManager
         ' Handlers are attached before StartRunning, so states and events raised while starting up
         ' reach the form.
         AddHandler mSystemManager.StateChanged, AddressOf frmMain_StateChanged
@@ -158,22 +158,22 @@ Public Class frmMain
             Using frmOpts As New frmOptions(Confirm)
                 ' These values are taken before the dialog so that changes can be detected after
                 ' it closes.
-                Dim oldStatusWindow As Double = App.Configuration.RG900_Tx_Power_dBm
-                Dim oldCountRefresh As Integer = App.Configuration.RX_sensitivity_dBm
-                Dim oldInfo1 As String = App.Configuration.Enabled_TX_Antennas
-                Dim oldInfo2 As String = App.Configuration.ReaderAddress
+                Dim oldTxPower As Double = App.Configuration.RG900_Tx_Power_dBm
+                Dim oldRxSensitivity As Integer = App.Configuration.RX_sensitivity_dBm
+                Dim oldAntennas As String = App.Configuration.Enabled_TX_Antennas
+                Dim oldReaderAddress As String = App.Configuration.ReaderAddress
                 frmOpts.ShowDialog()
 
                 ' The comparisons are case-sensitive, so a change in letter case alone still
                 ' triggers SetRFIDConfigurationChanged.
-                If oldStatusWindow <> App.Configuration.RG900_Tx_Power_dBm OrElse
-                 oldCountRefresh <> App.Configuration.RX_sensitivity_dBm OrElse
-                 String.Compare(oldInfo1, App.Configuration.Enabled_TX_Antennas, False) <> 0 Then
+                If oldTxPower <> App.Configuration.RG900_Tx_Power_dBm OrElse
+                 oldRxSensitivity <> App.Configuration.RX_sensitivity_dBm OrElse
+                 String.Compare(oldAntennas, App.Configuration.Enabled_TX_Antennas, False) <> 0 Then
                     mSystemManager.SetRFIDConfigurationChanged()
                 End If
 
                 ' Only a change to the reader's address reconnects the reader.
-                If String.Compare(oldInfo2, App.Configuration.ReaderAddress, False) <> 0 Then
+                If String.Compare(oldReaderAddress, App.Configuration.ReaderAddress, False) <> 0 Then
                     mSystemManager.ReconnectReader()
                 End If
             End Using
@@ -283,7 +283,7 @@ Public Class frmMain
             Case SystemManager.SysEventCode.AuthenticationChanged
                 HandleAuthChange(CType(syEvent.Data, AuthenticationReply))
             Case SystemManager.SysEventCode.StationLogOnChanged
-                HandlStationLogOnChange(CType(syEvent.Data, Station))
+                HandleStationLogOnChange(CType(syEvent.Data, Station))
             Case SystemManager.SysEventCode.TagObserved
                 UpdateObservedTagUI(CType(syEvent.Data, TagObservation))
             Case SystemManager.SysEventCode.HostStatusChanged
@@ -317,7 +317,7 @@ Public Class frmMain
         UIShowStationNumber(CStr(AuthReply.AssignedStationNumber))
     End Sub
 
-    Protected Sub HandlStationLogOnChange(ByVal StnReply As Station)
+    Protected Sub HandleStationLogOnChange(ByVal StnReply As Station)
         ' An empty Station leaves the current number shown.
         If Not StnReply.IsEmpty Then
             UIShowStationNumber(String.Format("{0} {1}", StnReply.StationNum.ToString, StnReply.Name))

@@ -123,7 +123,7 @@ Public Class LLRPControlTests
         Connect()
 
         Assert.AreEqual("Impinj", mCtrl.MfrName)
-        Assert.AreEqual("Speedway R420", mCtrl.ModeName)
+        Assert.AreEqual("Speedway R420", mCtrl.ModelName)
         Assert.AreEqual(LLRPComm.FIRMWARE_VERSION, mCtrl.FirmwareVersion)
         Assert.AreEqual(LLRPComm.SERIAL_NUMBER, mCtrl.SerialNumber)
         Assert.AreEqual(4, mCtrl.NumAntennas)

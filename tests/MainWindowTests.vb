@@ -50,7 +50,7 @@ Public Class MainWindowTests
             Assert.AreEqual(Drawing.Color.Red, Find(Frm, "lblReaderStatus").BackColor)
             Assert.AreEqual("Core: offline", Find(Frm, "lblCoreStatus").Text)
             Assert.AreEqual(0, CType(Find(Frm, "TabControl"), DevExpress.XtraTab.XtraTabControl).SelectedTabPageIndex)
-            Assert.IsTrue(SystemManager.SubscribeSystemManager().StopRunning(5000))
+            Assert.IsTrue(SystemManager.GetSystemManager().StopRunning(5000))
         End Using
     End Sub
 
@@ -82,6 +82,6 @@ Public Class MainWindowTests
 
         Assert.AreEqual(0, AnswerPrompts(New Queue(Of String)({"portal"}), AddressOf Frm.Close))
         Assert.IsTrue(Frm.IsDisposed)
-        Assert.IsFalse(SystemManager.SubscribeSystemManager().IsStarted)
+        Assert.IsFalse(SystemManager.GetSystemManager().IsStarted)
     End Sub
 End Class
