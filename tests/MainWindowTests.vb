@@ -39,7 +39,7 @@ Public Class MainWindowTests
         Return Messages
     End Function
 
-    ' Job: the window opens with its version, the reader red, the Core offline and the
+    ' The window opens with its version, the reader red, the Core offline and the
     ' "Contacting Core..." page.
     <Test>
     Public Sub StartsWithReaderAndCoreOffline()
@@ -54,7 +54,7 @@ Public Class MainWindowTests
         End Using
     End Sub
 
-    ' Rule: after an unhandled exception, answering Yes to "continue running?" clears the exit flag.
+    ' After an unhandled exception, answering Yes to "continue running?" clears the exit flag.
     <Test>
     Public Sub UnhandledException_YesKeepsTheApplication()
         Dim AppType As Type = GetType(frmMain).Assembly.GetType("App2.MainApplication")
@@ -71,7 +71,7 @@ Public Class MainWindowTests
         Assert.IsFalse(Args.ExitApplication)
     End Sub
 
-    ' Job: Quit asks for the password; a wrong one shows the message and the window stays, the
+    ' Quit asks for the password; a wrong one shows the message and the window stays, the
     ' right one closes it and stops the SystemManager.
     <Test>
     Public Sub QuitNeedsTheShutdownPassword()

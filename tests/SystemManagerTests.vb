@@ -110,7 +110,7 @@ Public Class SystemManagerTests
                               End Function), "the Core did not receive " & Line)
     End Sub
 
-    ' Job: with the reader and the Core up, each tag goes to the Core's record and the production
+    ' With the reader and the Core up, each tag goes to the Core's record and the production
     ' count in ProdCount.dat grows, least significant byte first.
     <Test>
     Public Sub TagsReachCoreRecordAndProductionCount()
@@ -128,7 +128,7 @@ Public Class SystemManagerTests
         Assert.IsTrue(WaitFor(Function() File.ReadAllBytes(DataFile("ProdCount.dat")).SequenceEqual(New Byte() {2, 0, 0, 0})))
     End Sub
 
-    ' Job: a restart reads the stored count back (300 is stored as 2C 01 00 00).
+    ' A restart reads the stored count back (300 is stored as 2C 01 00 00).
     <Test>
     Public Sub RestartReadsProductionCountBack()
         File.WriteAllBytes(DataFile("ProdCount.dat"), New Byte() {&H2C, &H1, 0, 0})
@@ -136,7 +136,7 @@ Public Class SystemManagerTests
         Assert.IsTrue(WaitFor(Function() mMgr.Count = 300UI))
     End Sub
 
-    ' Job: the daily clear empties the count and the file.
+    ' The daily clear empties the count and the file.
     <Test>
     Public Sub ProductionClearEmptiesCountAndFile()
         File.WriteAllBytes(DataFile("ProdCount.dat"), New Byte() {5, 0, 0, 0})
@@ -148,7 +148,7 @@ Public Class SystemManagerTests
         CollectionAssert.AreEqual(New Byte() {0, 0, 0, 0}, File.ReadAllBytes(DataFile("ProdCount.dat")))
     End Sub
 
-    ' Job: after the reader's address changed in the settings, the reader control connects there.
+    ' After the reader's address changed in the settings, the reader control connects there.
     <Test>
     Public Sub ReconnectReaderTakesTheNewAddress()
         App.Configuration.ReaderAddress = "127.0.0.2"
@@ -176,7 +176,7 @@ Public Class SystemManagerTests
         End Try
     End Sub
 
-    ' Rule: the Core refuses an empty user name; the manager never runs and sends no tag.
+    ' The Core refuses an empty user name; the manager never runs and sends no tag.
     <Test>
     Public Sub RefusedLogOnNeverRuns()
         App.Configuration.HostUserName = ""
@@ -190,7 +190,7 @@ Public Class SystemManagerTests
         Assert.AreEqual(0, RecordLines().Length)
     End Sub
 
-    ' Rule: a Core that refuses the station's log-on faults the reader; the reader back, with the
+    ' A Core that refuses the station's log-on faults the reader; the reader back, with the
     ' station known, runs again, and a tag that the Core then refuses faults the station.
     <Test>
     Public Sub ReaderFaultLeftOnReaderBackAndARefusedTagFaults()
@@ -211,7 +211,7 @@ Public Class SystemManagerTests
         Assert.AreEqual(0, RecordLines().Length)
     End Sub
 
-    ' Rule: the reader lost turns Running into Idle; back again, with the station known, the manager
+    ' The reader lost turns Running into Idle; back again, with the station known, the manager
     ' runs again and tags flow.
     <Test>
     Public Sub ReaderBackWhileStationKnownRunsAgain()
